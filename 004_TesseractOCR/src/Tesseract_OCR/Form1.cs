@@ -1,0 +1,432 @@
+using System;
+using System.Collections.Generic;
+using System.Data;
+using System.Data.OleDb;
+using System.Drawing;
+using System.IO;
+using System.Linq;
+using System.Messaging;
+using System.Windows.Forms;
+using Tesseract;
+
+using MySql.Data.MySqlClient;
+
+using System.Diagnostics;
+using System.Windows;
+
+using proInfiniteOCR;
+using proInfiniteOCR.Properties;
+
+namespace Tesseract_OCR
+{
+    internal class DBClass
+    {
+        /// <summary>
+        /// Wraps one MySQL connection and one command reused by every call on this instance, so an
+        /// instance is not meant to be shared across concurrent queries.
+        /// </summary>
+        private MySqlConnection cn = new MySqlConnection("server=sensor-db.example;database=sensor_data;password=YOUR_PASSWORD;username=sensor_user");
+        private MySqlCommand cmd = new MySqlCommand();
+        private string sql;
+
+        MySqlDataAdapter da;
+
+        public void RunInsertDeleteUpdateQry(string sql)
+        {
+            // A failed Open is swallowed here; the failure then surfaces from ExecuteNonQuery
+            // below, which is not inside a try.
+            try
+            {
+                cn.Open();
+            }
+            catch
+            {
+
+            }
+
+            cmd.Connection = cn;
+            cmd.CommandText = sql;
+            // If this throws, the Close below is skipped and the connection stays open on this
+            // instance.
+            cmd.ExecuteNonQuery();
+            try
+            {
+                cn.Close();
+            }
+            catch
+            {
+
+            }
+         }
+
+        public void RunInsertDeleteUpdateQry(string sql, params MySqlParameter[] parameters)
+        {
+            // Parameters are cleared before and after because the command object is shared, so
+            // values from one call never leak into the next.
+            cmd.Parameters.Clear();
+            cmd.Parameters.AddRange(parameters);
+            RunInsertDeleteUpdateQry(sql);
+            cmd.Parameters.Clear();
+        }
+
+        public DataTable GetRecords(string sql)
+        {
+            DataTable dt = new DataTable();
+
+            // MySqlDataAdapter.Fill opens and closes the connection itself when it is closed, so
+            // no explicit Open is needed here.
+            da = new MySqlDataAdapter(sql, cn);
+
+            da.Fill(dt);
+
+            return dt;
+        }
+
+        public DataTable GetRecords(string sql, params MySqlParameter[] parameters)
+        {
+            DataTable dt = new DataTable();
+
+            da = new MySqlDataAdapter(sql, cn);
+            da.SelectCommand.Parameters.AddRange(parameters);
+
+            da.Fill(dt);
+
+            return dt;
+        }
+    }
+}
+namespace Tesseract_OCR
+{
+    internal class DBClassLocal
+    {
+        /// <summary>
+        /// Same shape as DBClass but pointed at the local database; the lookup table tbl_alarm_list
+        /// is only ever read through this class.
+        /// </summary>
+        private MySqlConnection cn = new MySqlConnection("server=localhost;database=infinite;password=YOUR_PASSWORD;username=root");
+        private MySqlCommand cmd = new MySqlCommand();
+        private string sql;
+
+        MySqlDataAdapter da;
+
+        /// <summary>
+        /// Open failures are swallowed; the failure shows up from ExecuteNonQuery instead.
+        /// </summary>
+        public void RunInsertDeleteUpdateQry(string sql)
+        {
+            try
+            {
+                cn.Open();
+            }
+            catch
+            {
+
+            }
+
+            cmd.Connection = cn;
+            cmd.CommandText = sql;
+            cmd.ExecuteNonQuery();
+            try
+            {
+                cn.Close();
+            }
+            catch
+            {
+
+            }
+         }
+
+        /// <summary>
+        /// Clearing on both sides keeps the shared command free of parameters left over from an
+        /// earlier call.
+        /// </summary>
+        public void RunInsertDeleteUpdateQry(string sql, params MySqlParameter[] parameters)
+        {
+            cmd.Parameters.Clear();
+            cmd.Parameters.AddRange(parameters);
+            RunInsertDeleteUpdateQry(sql);
+            cmd.Parameters.Clear();
+        }
+
+        public DataTable GetRecords(string sql)
+        {
+            DataTable dt = new DataTable();
+
+            da = new MySqlDataAdapter(sql, cn);
+
+            da.Fill(dt);
+
+            return dt;
+        }
+
+        public DataTable GetRecords(string sql, params MySqlParameter[] parameters)
+        {
+            DataTable dt = new DataTable();
+
+            da = new MySqlDataAdapter(sql, cn);
+            da.SelectCommand.Parameters.AddRange(parameters);
+
+            da.Fill(dt);
+
+            return dt;
+        }
+    }
+}
+namespace Tesseract_OCR
+{
+public partial class Form1 : Form
+    {
+        public Form1()
+        {
+            InitializeComponent();
+            // Files must run before Proccess, which reads the last entry of the list this fills.
+            Files();
+
+            // Runs once at construction, so a startup with a readable screenshot sends one queue
+            // message before the window is shown.
+            Proccess();
+            
+        }
+
+        private void btOCR_Click(object sender, EventArgs e)
+        {
+            txtResult.Clear();
+            if (openFileDialog.ShowDialog() == DialogResult.OK)
+            {
+                Bitmap bmp = new Bitmap(openFileDialog.FileName);
+                // Relative tessdata path resolves against the working directory, unlike the
+                // absolute path used in Proccess.
+                TesseractEngine engine = new TesseractEngine(@"./tessdata", "eng", EngineMode.TesseractOnly);
+                Page page = engine.Process(bmp);
+                txtResult.Text = page.GetText();
+
+                string str = txtResult.Text;
+                
+                    try
+                    {
+                        if (str == "")
+                        {
+
+                        }
+                        else
+                        {
+                            string mystring;
+                            DataTable dt = new DataTable();
+
+                            DBClass myDB = new DBClass();
+                            DBClassLocal myDBA = new DBClassLocal();
+
+                            mystring = "insert into tbl_alarm (alarm_code, alarm, date, time) values (";
+                            mystring += "@code, ";
+                            mystring += "@alarm, ";
+                            mystring += "'" + DateTime.Now.ToString("yyyy-MM-dd") + "', ";
+                            mystring += "'" + DateTime.Now.ToString("HH:mm:ss") + "') ";
+                            // The same insert is written to both the remote and local databases,
+                            // with the raw OCR text used as both code and alarm.
+                            myDB.RunInsertDeleteUpdateQry(mystring, new MySqlParameter("@code", txtResult.Text), new MySqlParameter("@alarm", txtResult.Text));
+                            myDBA.RunInsertDeleteUpdateQry(mystring, new MySqlParameter("@code", txtResult.Text), new MySqlParameter("@alarm", txtResult.Text));
+
+
+                            str = "";
+                        }
+                    }
+                    catch
+                    {
+                     
+                    }
+
+                
+            }
+        }
+
+        private void Files()
+        {
+            // Directory.GetFiles gives no ordering guarantee, so the last list entry is taken as
+            // the newest only as far as the file system returns names in that order.
+            string[] fileArray = Directory.GetFiles(@"C:\Infinite\Alarm", "*.jpg");
+
+            foreach (string file in fileArray)
+            {
+                lstFile.Items.Add(file);
+            }
+        }
+
+       
+
+        /// <summary>
+        /// Returns false for any lowercase letter or any non letter/digit; an empty string returns
+        /// true.
+        /// </summary>
+        public static bool IsAllLettersOrDigits(string s)
+        {
+            if (s.Any(char.IsLower))
+                return false;
+
+            foreach (char c in s)
+            {
+                if (!char.IsLetterOrDigit(c))
+                   return false;
+            }
+            return true;
+        }
+
+        private void Proccess()
+        {
+            // No screenshots means nothing is sent or logged.
+            if (lstFile.Items.Count == 0)
+                return;
+
+            string value;
+            // The last list entry is treated as the screenshot to recognize.
+            string str = lstFile.Items[lstFile.Items.Count - 1].ToString();
+            Bitmap bmp = new Bitmap(str);
+            TesseractEngine engine = new TesseractEngine(@"C:/ProgramData/MyInf/tessdata", "eng", EngineMode.TesseractOnly);
+            Page page = engine.Process(bmp);
+            txtResult.Text = page.GetText();
+            value = page.GetText();
+            string st = txtResult.Text;
+
+            // Empty recognized text is reported as the fallback code 5801 on the queue and logged
+            // locally.
+            if (st == "")
+            {
+                // Queue label carries the code and a trailing ",1"; the message body is empty.
+                PushMessage("5801,1", "", ".\\private$\\sendalarm");
+
+                string mystring;
+                DataTable dt = new DataTable();
+
+                DBClass myDB = new DBClass();
+                DBClassLocal myDBA = new DBClassLocal();
+
+                mystring = "insert into tbl_alarm (alarm_code, alarm, file, date, time) values (";
+                mystring += "'5801', ";
+                mystring += "'Unidentified ERROR', ";
+                mystring += "@file, ";
+                mystring += "'" + DateTime.Now.ToString("yyyy-MM-dd") + "', ";
+                mystring += "'" + DateTime.Now.ToString("HH:mm:ss") + "') ";
+                myDBA.RunInsertDeleteUpdateQry(mystring, new MySqlParameter("@file", str));
+            }
+            else
+            {
+                string mystring;
+                DataTable dt = new DataTable();
+
+                DBClass myDB = new DBClass();
+                DBClassLocal myDBA = new DBClassLocal();
+                mystring = "SELECT * FROM tbl_alarm_list";
+                dt = myDBA.GetRecords(mystring);
+               
+                // Row count of the alarm list; ret below is 5801 plus this, for example 5801 + 12
+                // = 5813.
+                int count = dt.Rows.Count;
+
+                string replacement = " ";
+
+
+                // Line breaks are flattened to spaces so multi-line OCR output can be matched as
+                // one string against alarm_code.
+                string out1 = value.Trim().Replace("\r\n", replacement).Replace("\n", replacement).Replace("\r", replacement);
+
+                out1 = System.Text.RegularExpressions.Regex.Replace(out1.Trim(), @"\t|\n|\r", " ");
+                out1 = out1.Replace('\r', '\n');
+                out1 = out1.Replace(Environment.NewLine, " ");
+                // Strips this fixed text when it appears with two leading spaces, so the remainder
+                // can match a listed code.
+                out1 = out1.Replace("  L Load/Unload Wafer", "");
+
+                txtResult.Text = out1;
+                
+                long ret;
+                string newnumber;
+
+                string result32 = out1;
+                string result2 = out1;
+
+                ret = (5801 + count);
+                newnumber = ret.ToString();
+
+
+
+                // Text that was only whitespace becomes empty after trimming and gets the same
+                // fallback as no text.
+                if (out1 == "")
+                {
+                    PushMessage("5801,1", "", ".\\private$\\sendalarm");
+
+                    
+                    mystring = "insert into tbl_alarm (alarm_code, alarm, file, date, time) values (";
+                    mystring += "'5801', ";
+                    mystring += "'Unidentified ERROR', ";
+                    mystring += "@file, ";
+                    mystring += "'" + DateTime.Now.ToString("yyyy-MM-dd") + "', ";
+                    mystring += "'" + DateTime.Now.ToString("HH:mm:ss") + "') ";
+                    myDBA.RunInsertDeleteUpdateQry(mystring, new MySqlParameter("@file", str));
+
+                    st = "";
+
+                }
+                else
+                {
+                    DataTable dt1 = new DataTable();
+
+                    DBClassLocal myDBAA = new DBClassLocal();
+                    mystring = "select * from tbl_alarm_list where alarm_code = @code";
+                    // Exact match of the cleaned text against alarm_code; any OCR difference falls
+                    // through to the 5801 path.
+                    dt = myDBAA.GetRecords(mystring, new MySqlParameter("@code", out1));
+                    if (dt.Rows.Count > 0)
+                    {
+                        // Only the first matching row is used when several share the code.
+                        PushMessage(dt.Rows[0]["alarm_code_to_queue"].ToString() + ",1", "", ".\\private$\\sendalarm");
+
+
+                        mystring = "insert into tbl_alarm (alarm_code, alarm, file, date, time, data) values (";
+
+                        // alarm_code_to_queue is concatenated into the SQL rather than passed as a
+                        // parameter, so its value becomes part of the statement text.
+                        mystring += "'" + dt.Rows[0]["alarm_code_to_queue"].ToString() + "', ";
+                        mystring += "@alarm, ";
+                        mystring += "@file, ";
+                        mystring += "'" + DateTime.Now.ToString("yyyy-MM-dd") + "', ";
+                        mystring += "'" + DateTime.Now.ToString("HH:mm:ss") + "', ";
+                        mystring += "@data) ";
+                        myDBA.RunInsertDeleteUpdateQry(mystring, new MySqlParameter("@alarm", out1), new MySqlParameter("@file", str), new MySqlParameter("@data", out1));
+                    }
+                    else
+                    {
+                        // Unknown text is still reported, as 5801, so every processed screenshot
+                        // yields one queue message.
+                        PushMessage("5801,1", "", ".\\private$\\sendalarm");
+
+
+                        mystring = "insert into tbl_alarm (alarm_code, alarm, file, date, time) values (";
+                        mystring += "'5801', ";
+                        mystring += "'Unidentified ERROR', ";
+                        mystring += "@file, ";
+                        mystring += "'" + DateTime.Now.ToString("yyyy-MM-dd") + "', ";
+                        mystring += "'" + DateTime.Now.ToString("HH:mm:ss") + "') ";
+                        myDBA.RunInsertDeleteUpdateQry(mystring, new MySqlParameter("@file", str));
+
+                      
+
+                    }
+                    st = "";
+                }
+            }
+        }
+
+        /// <summary>
+        /// Sends strMessage as the body and strLabel as the label; the queue path must already
+        /// exist or Send throws.
+        /// </summary>
+        private void PushMessage(string strLabel, String strMessage, string strQueuePath)
+        {
+            MessageQueue MQ = new MessageQueue(strQueuePath);
+            System.Messaging.Message M = new System.Messaging.Message(strMessage);
+            MQ.Send(M, strLabel);
+        }
+
+
+    }
+}
