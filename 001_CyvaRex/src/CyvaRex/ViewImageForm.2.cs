@@ -99,7 +99,7 @@ namespace CyvaRex
 					config.persistent.Quality = configureVideoForm.trackBar1.Value;
 
 					config.persistent.Interval = (int)configureVideoForm.numericUpDown1.Value;
-					config.persistent.UsbMode = (configureVideoForm.checkBox2.Checked ? UsbModes.Flash : UsbModes.HID);
+					config.persistent.UsbMode = (configureVideoForm.checkBox2.Checked ? UsbModes.Flash : UsbModes.Com);
 				}
 			}
 

@@ -1,0 +1,9 @@
+using System;
+
+namespace CyvaRex
+{
+    public class IOCard
+    {
+        public void WriteCoils(short value) { throw new NotImplementedException(); }
+    }
+}
