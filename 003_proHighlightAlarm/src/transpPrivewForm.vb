@@ -132,6 +132,9 @@ Public Class transpPrivewForm
         ' This runs after both Try blocks, so it is reached after a swallowed error. It is not
         ' reached when the width check exits the Sub early.
         Dim m_Setting As New Config
+        Dim reader3 = New StreamReader("C:\ProgramData\Infinite\Settings.xml")
+        m_Setting.persistent = New System.Xml.Serialization.XmlSerializer(m_Setting.persistent.GetType).Deserialize(reader3)
+        reader3.Close()
         m_Setting.persistent.AutoForceWidth = True
         m_Setting.persistent.AutoForceHeight = True
         m_Setting.persistent.AutoTopMargin = True

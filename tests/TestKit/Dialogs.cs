@@ -15,6 +15,7 @@ namespace TestKit
     {
         static readonly Queue<Action<Form>> answers = new Queue<Action<Form>>();
         static readonly HashSet<Form> seen = new HashSet<Form>();
+        static readonly Dictionary<Form, DateTime> opened = new Dictionary<Form, DateTime>();
         static Timer timer;
         static int timerThread;
 
@@ -32,6 +33,9 @@ namespace TestKit
                 timer.Tick += Tick;
                 timer.Start();
             }
+            // Mono's file dialogs open in the last folder used: make it the test's own.
+            typeof(Form).Assembly.GetType("System.Windows.Forms.MWFConfig").GetMethod("SetValue")
+                .Invoke(null, new object[] { "FileDialog", "LastFolder", AppDomain.CurrentDomain.BaseDirectory });
             Shown.Clear();
             answers.Clear();
             foreach (var a in script)
@@ -94,6 +98,12 @@ namespace TestKit
             foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
             {
                 if (!f.Modal || !f.Visible || seen.Contains(f))
+                    continue;
+                // Mono's file dialog hangs when answered while it still draws the thumbnails of
+                // the folder it opened in: give it time first.
+                if (!opened.ContainsKey(f))
+                    opened[f] = DateTime.Now;
+                if (f.GetType().FullName.Contains("CommonDialog") && DateTime.Now - opened[f] < TimeSpan.FromSeconds(2))
                     continue;
                 seen.Add(f);
                 Shown.Add(TextOf(f));

@@ -14,6 +14,9 @@ namespace CyvaRex
             Application.EnableVisualStyles();
             Application.SetCompatibleTextRenderingDefault(false);
             Application.Run(new ViewImageForm());
+            // Mono's System.Messaging keeps its RabbitMQ connection on foreground threads that
+            // nothing closes, so the process would outlive its window without this.
+            Environment.Exit(0);
         }
     }
 }

@@ -15,6 +15,9 @@ namespace Tesseract_OCR
             Application.EnableVisualStyles();
             Application.SetCompatibleTextRenderingDefault(false);
             Application.Run(new Form1());
+            // Mono's System.Messaging keeps its RabbitMQ connection on foreground threads that
+            // nothing closes, so the process would outlive its window without this.
+            Environment.Exit(0);
         }
     }
 }

@@ -20,7 +20,7 @@ namespace proInfiniteOCR
     /// Default values for saved settings; each field keeps the value shown until something
     /// overwrites it.
     /// </summary>
-    public class Persistent
+    public partial class Persistent
     {
         public string WindowGeometry = String.Empty;
         public string ComPort = String.Empty;
