@@ -31,7 +31,12 @@ mysql -uroot < db/schema.sql
 for d in Infinite/Alarm Infinite/RawAlarm ProgramData/MyInf/tessdata ProgramData/Infinite QGEMService; do
   mkdir -p "$CDRIVE_ROOT/$d"
 done
-[ -f "$CDRIVE_ROOT/ProgramData/Infinite/Settings.xml" ] || cp 003_proHighlightAlarm/src/Settings.xml "$CDRIVE_ROOT/ProgramData/Infinite/Settings.xml"
+# The saved settings (shared by 001 and 003), pointed at this machine: the image store, the
+# frame grabber's and the IO card's ports (the stand-ins below).
+SETTINGS="$CDRIVE_ROOT/ProgramData/Infinite/Settings.xml"
+[ -f "$SETTINGS" ] || sed -e 's#<ImageStore />#<ImageStore>C:\\Infinite\\RawAlarm\\</ImageStore>#' \
+  -e 's#<ComPort />#<ComPort>/dev/ttyUSB0</ComPort>#' -e 's#<IOPort>COM5</IOPort>#<IOPort>/dev/ttyUSB1</IOPort>#' \
+  003_proHighlightAlarm/src/Settings.xml > "$SETTINGS"
 [ -f "$CDRIVE_ROOT/QGEMService/GEM.mdb" ] || sqlite3 "$CDRIVE_ROOT/QGEMService/GEM.mdb" < stubs/OleDb/secs_alarm.sql
 
 # English model with the legacy engine (EngineMode.TesseractOnly), from the npm registry.
@@ -44,4 +49,12 @@ if [ ! -f "$MODEL" ]; then
   rm -rf "$tmp"
 fi
 cp -f "$MODEL" "$CDRIVE_ROOT/ProgramData/MyInf/tessdata/eng.traineddata"
+
+# Build, then start the stand-ins: frame grabber on /dev/ttyUSB0, IO card on /dev/ttyUSB1,
+# machine software on localhost:9100 (App.config of 001). Logs in /tmp/kit-*.log.
+./build.sh
+start() { pgrep -f "$1" >/dev/null || nohup mono "$@" > "/tmp/kit-$(basename "$1" .exe).log" 2>&1 & }
+start stubs/FrameGrabber/bin/Debug/FrameGrabber.exe /dev/ttyUSB0
+start stubs/IOCard/bin/Debug/IOCard.exe /dev/ttyUSB1
+start stubs/MachineSoftware/bin/Debug/MachineSoftware.exe 9100
 echo "setup done (drive C: is $CDRIVE_ROOT)"

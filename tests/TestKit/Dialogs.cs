@@ -95,6 +95,10 @@ namespace TestKit
 
         static void Tick(object sender, EventArgs e)
         {
+            // Mono reuses a file dialog's form: once hidden it may come back as a new dialog.
+            seen.RemoveWhere(x => x.IsDisposed || !x.Visible);
+            foreach (var x in opened.Keys.Where(x => x.IsDisposed || !x.Visible).ToList())
+                opened.Remove(x);
             foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
             {
                 if (!f.Modal || !f.Visible || seen.Contains(f))

@@ -63,15 +63,8 @@ namespace CyvaRex
                 lblErrorMessage.Text = exc.Message;
             }
 
-            LoadImageList();
-
-            lstPorts.Items.AddRange(System.IO.Ports.SerialPort.GetPortNames());
-            lstBaudrate.Items.AddRange(new object[] { "9600", "19200", "38400", "57600", "115200", "230400" });
-            lstPorts.Text = config.persistent.IOPort;
-            lstBaudrate.Text = config.persistent.IOBoud;
-            if (config.persistent.AutoConnect)
-                ConnectIOCard();
-
+            // Connected before anything can show a message box, inside which timerMultiple may
+            // already tick and publish.
             try
             {
                 clientSub = new MqttClient(ConfigurationManager.AppSettings["MqttBroker"]);
@@ -81,6 +74,15 @@ namespace CyvaRex
             {
                 lblErrorMessage.Text = exc.Message;
             }
+
+            LoadImageList();
+
+            lstPorts.Items.AddRange(System.IO.Ports.SerialPort.GetPortNames());
+            lstBaudrate.Items.AddRange(new object[] { "9600", "19200", "38400", "57600", "115200", "230400" });
+            lstPorts.Text = config.persistent.IOPort;
+            lstBaudrate.Text = config.persistent.IOBoud;
+            if (config.persistent.AutoConnect)
+                ConnectIOCard();
         }
 
         private void ViewImageForm_Shown(object sender, EventArgs e)
