@@ -7,9 +7,10 @@ cd "$(dirname "$0")"
 export CDRIVE_ROOT="${CDRIVE_ROOT:-/srv/C}"
 
 PKGS="mono-complete libgdiplus xvfb xauth x11-apps xdotool imagemagick mariadb-server rabbitmq-server
-      mosquitto mosquitto-clients libtesseract5 liblept5 tesseract-ocr-eng sqlite3 libsqlite3-0 gcc npm"
+      mosquitto mosquitto-clients libtesseract5 liblept5 tesseract-ocr-eng sqlite3 libsqlite3-0 gcc"
 missing=""
 for p in $PKGS; do dpkg -s "$p" >/dev/null 2>&1 || missing="$missing $p"; done
+command -v npm >/dev/null || missing="$missing npm"   # the machine's Node.js usually brings it
 if [ -n "$missing" ]; then
   apt-get update -qq
   DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $missing >/dev/null
@@ -53,7 +54,10 @@ cp -f "$MODEL" "$CDRIVE_ROOT/ProgramData/MyInf/tessdata/eng.traineddata"
 # Build, then start the stand-ins: frame grabber on /dev/ttyUSB0, IO card on /dev/ttyUSB1,
 # machine software on localhost:9100 (App.config of 001). Logs in /tmp/kit-*.log.
 ./build.sh
-start() { pgrep -f "$1" >/dev/null || nohup mono "$@" > "/tmp/kit-$(basename "$1" .exe).log" 2>&1 & }
+start() {
+  pgrep -f "$1" >/dev/null && return
+  setsid nohup mono "$@" > "/tmp/kit-$(basename "$1" .exe).log" 2>&1 < /dev/null &
+}
 start stubs/FrameGrabber/bin/Debug/FrameGrabber.exe /dev/ttyUSB0
 start stubs/IOCard/bin/Debug/IOCard.exe /dev/ttyUSB1
 start stubs/MachineSoftware/bin/Debug/MachineSoftware.exe 9100
