@@ -27,6 +27,8 @@ using System.Linq;
 using System.Runtime.InteropServices;
 using System.Text;
 using System.Threading;
+using StandIns;
+using static StandIns.Pty;
 
 namespace FrameGrabber
 {
@@ -53,30 +55,20 @@ namespace FrameGrabber
         static int Main(string[] args)
         {
             link = args.Length > 0 ? args[0] : "/dev/ttyUSB0";
-            master = posix_openpt(O_RDWR | O_NOCTTY);
-            if (master < 0 || grantpt(master) != 0 || unlockpt(master) != 0)
+            int s;
+            string slave;
+            try
             {
-                Console.Error.WriteLine("FrameGrabber: no pseudo-terminal (errno " + Marshal.GetLastWin32Error() + ")");
+                master = Pty.Open(link, out s, out slave);
+            }
+            catch (IOException e)
+            {
+                Console.Error.WriteLine("FrameGrabber: " + e.Message);
                 return 1;
             }
-            fcntl(master, F_SETFL, O_NONBLOCK);
-            string slave = Marshal.PtrToStringAnsi(ptsname(master));
-
-            // A raw line: picture bytes pass unchanged and nothing is echoed back.
-            int s = open(slave, O_RDWR | O_NOCTTY);
-            byte[] termios = new byte[256];
-            tcgetattr(s, termios);
-            cfmakeraw(termios);
-            tcsetattr(s, 0, termios);
+            // The slave is closed: the master then reports a hang-up while no program has the port open.
             close(s);
 
-            if (readlink(link, new byte[1], (IntPtr)1).ToInt64() >= 0)
-                unlink(link);
-            if (symlink(slave, link) != 0)
-            {
-                Console.Error.WriteLine("FrameGrabber: cannot link " + link + " (errno " + Marshal.GetLastWin32Error() + ")");
-                return 1;
-            }
             // The link goes when the stand-in is stopped (kill or Ctrl-C).
             Thread stop = new Thread(() =>
             {
@@ -387,7 +379,6 @@ namespace FrameGrabber
             }
         }
 
-        const int O_RDWR = 2, O_NOCTTY = 0x100, O_NONBLOCK = 0x800, F_SETFL = 4;
         const short POLLIN = 1, POLLOUT = 4, POLLHUP = 0x10;
 
         [StructLayout(LayoutKind.Sequential)]
@@ -398,21 +389,6 @@ namespace FrameGrabber
             public short revents;
         }
 
-        [DllImport("libc", SetLastError = true)] static extern int posix_openpt(int flags);
-        [DllImport("libc", SetLastError = true)] static extern int grantpt(int fd);
-        [DllImport("libc", SetLastError = true)] static extern int unlockpt(int fd);
-        [DllImport("libc")] static extern IntPtr ptsname(int fd);
-        [DllImport("libc")] static extern int fcntl(int fd, int cmd, int arg);
-        [DllImport("libc", SetLastError = true)] static extern int open(string path, int flags);
-        [DllImport("libc")] static extern int close(int fd);
-        [DllImport("libc", SetLastError = true)] static extern IntPtr read(int fd, byte[] buf, IntPtr count);
-        [DllImport("libc", SetLastError = true)] static extern IntPtr write(int fd, byte[] buf, IntPtr count);
         [DllImport("libc", SetLastError = true)] static extern int poll([In, Out] PollFd[] fds, uint nfds, int timeout);
-        [DllImport("libc")] static extern int tcgetattr(int fd, byte[] termios);
-        [DllImport("libc")] static extern void cfmakeraw(byte[] termios);
-        [DllImport("libc")] static extern int tcsetattr(int fd, int when, byte[] termios);
-        [DllImport("libc", SetLastError = true)] static extern int symlink(string target, string linkpath);
-        [DllImport("libc")] static extern int unlink(string path);
-        [DllImport("libc")] static extern IntPtr readlink(string path, byte[] buf, IntPtr size);
     }
 }

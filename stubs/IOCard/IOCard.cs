@@ -7,28 +7,14 @@
 // Run: mono IOCard.exe /dev/ttyUSB1
 using System;
 using System.IO;
-using System.Runtime.InteropServices;
 using System.Threading;
+using StandIns;
+using static StandIns.Pty;
 
 namespace IOCardStandIn
 {
     static class Program
     {
-        [DllImport("libc", SetLastError = true)] static extern int posix_openpt(int flags);
-        [DllImport("libc", SetLastError = true)] static extern int grantpt(int fd);
-        [DllImport("libc", SetLastError = true)] static extern int unlockpt(int fd);
-        [DllImport("libc")] static extern IntPtr ptsname(int fd);
-        [DllImport("libc", SetLastError = true)] static extern int open(string path, int flags);
-        [DllImport("libc", SetLastError = true)] static extern int fcntl(int fd, int cmd, int arg);
-        [DllImport("libc", SetLastError = true)] static extern int tcgetattr(int fd, byte[] termios);
-        [DllImport("libc")] static extern void cfmakeraw(byte[] termios);
-        [DllImport("libc", SetLastError = true)] static extern int tcsetattr(int fd, int actions, byte[] termios);
-        [DllImport("libc", SetLastError = true)] static extern IntPtr read(int fd, byte[] buf, IntPtr count);
-        [DllImport("libc", SetLastError = true)] static extern IntPtr write(int fd, byte[] buf, IntPtr count);
-        [DllImport("libc", SetLastError = true)] static extern int symlink(string target, string linkpath);
-        [DllImport("libc", SetLastError = true)] static extern int unlink(string path);
-
-        const int O_RDWR = 2, O_NOCTTY = 0x100, O_NONBLOCK = 0x800, F_SETFL = 4;
         const byte Unit = 1;
         const int Points = 8;
         const int SilenceMs = 10;
@@ -42,23 +28,11 @@ namespace IOCardStandIn
                 Console.Error.WriteLine("usage: IOCard.exe /dev/ttyUSB<n>");
                 return 2;
             }
-            int master = posix_openpt(O_RDWR | O_NOCTTY);
-            if (master < 0 || grantpt(master) != 0 || unlockpt(master) != 0)
-                throw new IOException("no pty: errno " + Marshal.GetLastWin32Error());
-            string slaveName = Marshal.PtrToStringAnsi(ptsname(master));
-
-            // Keep the slave side open ourselves: raw mode from the start, and the master never
-            // sees a hang-up while the program closes and reopens the port.
-            int slave = open(slaveName, O_RDWR | O_NOCTTY);
-            byte[] termios = new byte[256];
-            tcgetattr(slave, termios);
-            cfmakeraw(termios);
-            tcsetattr(slave, 0, termios);
-
-            unlink(args[0]);
-            if (symlink(slaveName, args[0]) != 0)
-                throw new IOException("cannot link " + args[0] + ": errno " + Marshal.GetLastWin32Error());
-            fcntl(master, F_SETFL, O_RDWR | O_NONBLOCK);
+            // The slave side stays open here: the master never sees a hang-up while the program
+            // closes and reopens the port.
+            int slave;
+            string slaveName;
+            int master = Pty.Open(args[0], out slave, out slaveName);
             Console.WriteLine("IO card (Modbus RTU unit " + Unit + ") on " + args[0] + " -> " + slaveName);
 
             byte[] frame = new byte[256];

@@ -9,7 +9,7 @@ namespace CyvaRex
     /// power-up defaults. ViewImageForm fills and reads the controls and wires button2 (Write to
     /// device), button4 (Advanced), button5 (Time) and button6 (Read from device).
     /// </summary>
-    public class ConfigureVideoForm : Form
+    public class ConfigureVideoForm : DialogForm
     {
         public Button button2 = new Button(), button4 = new Button(), button5 = new Button(), button6 = new Button();
         public CheckBox checkBox1 = new CheckBox(), checkBox2 = new CheckBox(), checkBox3 = new CheckBox(), checkBox4 = new CheckBox();
@@ -21,14 +21,6 @@ namespace CyvaRex
 
         public ConfigureVideoForm()
         {
-            Text = "Device Configuration";
-            FormBorderStyle = FormBorderStyle.FixedDialog;
-            MaximizeBox = false;
-            MinimizeBox = false;
-            ShowInTaskbar = false;
-            StartPosition = FormStartPosition.CenterParent;
-            ClientSize = new Size(440, 400);
-
             // The item order is the order of ImageResize and of the Timestamping indexes that
             // ViewImageForm uses.
             Controls.Add(new Label { Text = "Picture size:", Location = new Point(12, 15), AutoSize = true });
@@ -88,12 +80,7 @@ namespace CyvaRex
             button5.SetBounds(150, 330, 130, 23);
             Controls.AddRange(new Control[] { button2, button6, button4, button5 });
 
-            Button buttonOK = new Button { Text = "OK", DialogResult = DialogResult.OK, Bounds = new Rectangle(272, 366, 75, 23) };
-            Button buttonCancel = new Button { Text = "Cancel", DialogResult = DialogResult.Cancel, Bounds = new Rectangle(353, 366, 75, 23) };
-            Controls.Add(buttonOK);
-            Controls.Add(buttonCancel);
-            AcceptButton = buttonOK;
-            CancelButton = buttonCancel;
+            SetUpDialog("Device Configuration", 440, 400, true);
             UpdateQuality();
         }
 
@@ -108,7 +95,7 @@ namespace CyvaRex
     /// time; otherwise the computer's clock is sent. The hour that SetTime takes is a 24-hour one.
     /// ViewImageForm wires button4 (Set time on device) and button6 (Get time from device).
     /// </summary>
-    public class ConfigureTimeForm : Form
+    public class ConfigureTimeForm : DialogForm
     {
         public Button button4 = new Button(), button6 = new Button();
         public CheckBox checkBox1 = new CheckBox();
@@ -120,14 +107,6 @@ namespace CyvaRex
 
         public ConfigureTimeForm()
         {
-            Text = "Time Settings";
-            FormBorderStyle = FormBorderStyle.FixedDialog;
-            MaximizeBox = false;
-            MinimizeBox = false;
-            ShowInTaskbar = false;
-            StartPosition = FormStartPosition.CenterParent;
-            ClientSize = new Size(400, 250);
-
             GroupBox groupFormat = new GroupBox { Text = "Format", Bounds = new Rectangle(12, 10, 376, 50) };
             radioButton1.Text = "12 hours";
             radioButton1.SetBounds(10, 20, 120, 22);
@@ -163,12 +142,7 @@ namespace CyvaRex
             button6.SetBounds(160, 172, 140, 23);
             Controls.AddRange(new Control[] { button4, button6 });
 
-            Button buttonOK = new Button { Text = "OK", DialogResult = DialogResult.OK, Bounds = new Rectangle(232, 216, 75, 23) };
-            Button buttonCancel = new Button { Text = "Cancel", DialogResult = DialogResult.Cancel, Bounds = new Rectangle(313, 216, 75, 23) };
-            Controls.Add(buttonOK);
-            Controls.Add(buttonCancel);
-            AcceptButton = buttonOK;
-            CancelButton = buttonCancel;
+            SetUpDialog("Time Settings", 400, 250, true);
             checkBox1_CheckedChanged(this, EventArgs.Empty);
         }
 
@@ -239,7 +213,7 @@ namespace CyvaRex
     /// Advanced Settings: each value with its Auto box (a ticked box leaves the value to the device
     /// and disables it), encryption, and the serial output with its baud rate.
     /// </summary>
-    public class ConfigureVideo2Form : Form
+    public class ConfigureVideo2Form : DialogForm
     {
         public CheckBox checkBox1 = new CheckBox(), checkBox2 = new CheckBox(), checkBox3 = new CheckBox(), checkBox4 = new CheckBox(), checkBox5 = new CheckBox(), checkBox6 = new CheckBox(), checkBox7 = new CheckBox(), checkBox8 = new CheckBox(), checkBox9 = new CheckBox(), checkBox10 = new CheckBox(), checkBox11 = new CheckBox();
         public NumericUpDown numericUpDown1 = new NumericUpDown(), numericUpDown2 = new NumericUpDown(), numericUpDown3 = new NumericUpDown(), numericUpDown4 = new NumericUpDown(), numericUpDown5 = new NumericUpDown(), numericUpDown6 = new NumericUpDown(), numericUpDown7 = new NumericUpDown(), numericUpDown8 = new NumericUpDown(), numericUpDown9 = new NumericUpDown(), numericUpDown10 = new NumericUpDown();
@@ -247,14 +221,6 @@ namespace CyvaRex
 
         public ConfigureVideo2Form()
         {
-            Text = "Advanced Settings";
-            FormBorderStyle = FormBorderStyle.FixedDialog;
-            MaximizeBox = false;
-            MinimizeBox = false;
-            ShowInTaskbar = false;
-            StartPosition = FormStartPosition.CenterParent;
-            ClientSize = new Size(360, 400);
-
             // The maxima are the limits to which ViewImageForm clamps what the device sends.
             int y = 12;
             foreach (var item in new[] { new { Box = checkBox1, Value = numericUpDown1, Text = "Brightness", Max = 255 },
@@ -304,12 +270,7 @@ namespace CyvaRex
             Controls.Add(checkBox11);
             Controls.Add(numericUpDown10);
 
-            Button buttonOK = new Button { Text = "OK", DialogResult = DialogResult.OK, Bounds = new Rectangle(192, 366, 75, 23) };
-            Button buttonCancel = new Button { Text = "Cancel", DialogResult = DialogResult.Cancel, Bounds = new Rectangle(273, 366, 75, 23) };
-            Controls.Add(buttonOK);
-            Controls.Add(buttonCancel);
-            AcceptButton = buttonOK;
-            CancelButton = buttonCancel;
+            SetUpDialog("Advanced Settings", 360, 400, true);
         }
 
         public void checkBox1_CheckedChanged(object sender, EventArgs e) { numericUpDown1.Enabled = !checkBox1.Checked; }

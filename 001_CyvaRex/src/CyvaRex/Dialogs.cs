@@ -4,10 +4,39 @@ using System.Windows.Forms;
 namespace CyvaRex
 {
     /// <summary>
+    /// What the program's dialogs share: a fixed dialog centred on its owner, with OK (and
+    /// Cancel, which gives DialogResult.Cancel) at the bottom right.
+    /// </summary>
+    public class DialogForm : Form
+    {
+        protected void SetUpDialog(string text, int width, int height, bool withCancel)
+        {
+            Text = text;
+            FormBorderStyle = FormBorderStyle.FixedDialog;
+            MaximizeBox = false;
+            MinimizeBox = false;
+            ShowInTaskbar = false;
+            StartPosition = FormStartPosition.CenterParent;
+            ClientSize = new Size(width, height);
+
+            Button buttonOK = new Button { Text = "OK", DialogResult = DialogResult.OK, Bounds = new Rectangle(width - (withCancel ? 168 : 87), height - 34, 75, 23) };
+            Controls.Add(buttonOK);
+            AcceptButton = buttonOK;
+            CancelButton = buttonOK;
+            if (withCancel)
+            {
+                Button buttonCancel = new Button { Text = "Cancel", DialogResult = DialogResult.Cancel, Bounds = new Rectangle(width - 87, height - 34, 75, 23) };
+                Controls.Add(buttonCancel);
+                CancelButton = buttonCancel;
+            }
+        }
+    }
+
+    /// <summary>
     /// Application Preferences: the image store folder, the five options and what to do with the
     /// device's configuration and clock on connection. ViewImageForm reads and fills the controls.
     /// </summary>
-    public class ApplicationPreferencesForm : Form
+    public class ApplicationPreferencesForm : DialogForm
     {
         public TextBox textBox1 = new TextBox();
         public CheckBox checkBox1 = new CheckBox(), checkBox2 = new CheckBox(), checkBox3 = new CheckBox(), checkBox4 = new CheckBox(), checkBox5 = new CheckBox();
@@ -15,14 +44,6 @@ namespace CyvaRex
 
         public ApplicationPreferencesForm()
         {
-            Text = "Application Preferences";
-            FormBorderStyle = FormBorderStyle.FixedDialog;
-            MaximizeBox = false;
-            MinimizeBox = false;
-            ShowInTaskbar = false;
-            StartPosition = FormStartPosition.CenterParent;
-            ClientSize = new Size(440, 420);
-
             Controls.Add(new Label { Text = "Image store folder:", Location = new Point(12, 15), AutoSize = true });
             textBox1.SetBounds(12, 35, 416, 20);
             Controls.Add(textBox1);
@@ -59,32 +80,19 @@ namespace CyvaRex
             groupBox2.Controls.AddRange(new Control[] { radioButton4, radioButton5 });
             Controls.Add(groupBox2);
 
-            Button buttonOK = new Button { Text = "OK", DialogResult = DialogResult.OK, Bounds = new Rectangle(272, 386, 75, 23) };
-            Button buttonCancel = new Button { Text = "Cancel", DialogResult = DialogResult.Cancel, Bounds = new Rectangle(353, 386, 75, 23) };
-            Controls.Add(buttonOK);
-            Controls.Add(buttonCancel);
-            AcceptButton = buttonOK;
-            CancelButton = buttonCancel;
+            SetUpDialog("Application Preferences", 440, 420, true);
         }
     }
 
     /// <summary>
     /// Image Properties: path, width, height, size in KB and JPEG ratio, as ViewImageForm fills them.
     /// </summary>
-    public class ImagePropertiesForm : Form
+    public class ImagePropertiesForm : DialogForm
     {
         public TextBox textBox1 = new TextBox(), textBox2 = new TextBox(), textBox3 = new TextBox(), textBox4 = new TextBox(), textBox5 = new TextBox();
 
         public ImagePropertiesForm()
         {
-            Text = "Image Properties";
-            FormBorderStyle = FormBorderStyle.FixedDialog;
-            MaximizeBox = false;
-            MinimizeBox = false;
-            ShowInTaskbar = false;
-            StartPosition = FormStartPosition.CenterParent;
-            ClientSize = new Size(440, 190);
-
             int y = 12;
             foreach (var item in new[] { new { Box = textBox5, Text = "File:" },
                 new { Box = textBox1, Text = "Width (pixels):" },
@@ -99,10 +107,7 @@ namespace CyvaRex
                 y += 28;
             }
 
-            Button buttonOK = new Button { Text = "OK", DialogResult = DialogResult.OK, Bounds = new Rectangle(353, 156, 75, 23) };
-            Controls.Add(buttonOK);
-            AcceptButton = buttonOK;
-            CancelButton = buttonOK;
+            SetUpDialog("Image Properties", 440, 190, false);
         }
     }
 }

@@ -155,19 +155,6 @@ namespace CyvaRex
             Bar.Value = Value;
         }
 
-        private void zoomToFitToolStripMenuItem_Click(object sender, EventArgs e)
-        {
-            try
-            {
-                FitToScreen();
-            }
-
-            catch (Exception exc)
-            {
-                MessageBox.Show(exc.Message + "\n" + exc.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Warning);
-            }
-        }
-
         private void zoomToFitToolStripMenuItem1_Click(object sender, EventArgs e)
         {
             try
@@ -181,37 +168,11 @@ namespace CyvaRex
             }
         }
 
-        private void zoomActualPixelsToolStripMenuItem_Click(object sender, EventArgs e)
-        {
-            try
-            {
-                SetZoom(1);
-            }
-
-            catch (Exception exc)
-            {
-                MessageBox.Show(exc.Message + "\n" + exc.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Warning);
-            }
-        }
-
         private void zoomActualPixelsToolStripMenuItem1_Click(object sender, EventArgs e)
         {
             try
             {
                 SetZoom(1);
-            }
-
-            catch (Exception exc)
-            {
-                MessageBox.Show(exc.Message + "\n" + exc.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Warning);
-            }
-        }
-
-        private void zoomRectangleToolStripMenuItem_Click(object sender, EventArgs e)
-        {
-            try
-            {
-                ArmZoomRectangle();
             }
 
             catch (Exception exc)
@@ -431,6 +392,21 @@ namespace CyvaRex
         private void propertiesToolStripMenuItem_Click(object sender, EventArgs e)
         {
             propertiesToolStripMenuItem1_Click(sender, e);
+        }
+
+        private void zoomToFitToolStripMenuItem_Click(object sender, EventArgs e)
+        {
+            zoomToFitToolStripMenuItem1_Click(sender, e);
+        }
+
+        private void zoomActualPixelsToolStripMenuItem_Click(object sender, EventArgs e)
+        {
+            zoomActualPixelsToolStripMenuItem1_Click(sender, e);
+        }
+
+        private void zoomRectangleToolStripMenuItem_Click(object sender, EventArgs e)
+        {
+            zoomRectangleToolStripMenuItem1_Click(sender, e);
         }
 
         private void connectToolStripMenuItem_Click(object sender, EventArgs e)

@@ -87,7 +87,7 @@ namespace CyvaRex
 
         private void ViewImageForm_Shown(object sender, EventArgs e)
         {
-            FitToScreen();
+            // The first image was fitted when Load selected it, and a resized pane fits it again.
             UpdateInterface();
         }
 

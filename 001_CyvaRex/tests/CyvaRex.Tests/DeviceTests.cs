@@ -3,11 +3,11 @@ using System.Diagnostics;
 using System.Drawing;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Windows.Forms;
 using proInfiniteOCR;
 using TestKit;
 using Xunit;
+using static CyvaRex.Tests.FormAccess;
 
 namespace CyvaRex.Tests
 {
@@ -33,11 +33,6 @@ namespace CyvaRex.Tests
 
     public class DeviceTests : IClassFixture<FrameGrabberStandIn>, IDisposable
     {
-        const BindingFlags Any = BindingFlags.NonPublic | BindingFlags.Instance;
-
-        static T Get<T>(object form, string name) { return (T)form.GetType().GetField(name, Any).GetValue(form); }
-        static object Call(object form, string method, params object[] args) { return form.GetType().GetMethod(method, Any).Invoke(form, args); }
-
         readonly string store = Path.Combine(Path.GetTempPath(), "device-test-" + Guid.NewGuid().ToString("N")) + "/";
         ViewImageForm form;
 
@@ -55,8 +50,7 @@ namespace CyvaRex.Tests
         {
             Dialogs.Expect();
             form = new ViewImageForm();
-            foreach (var t in new[] { "timerRemoteCommand", "timerMultiple", "timerModbusIOCard", "timerMillis", "timerImageMgr" })
-                Get<Timer>(form, t).Enabled = false;
+            StopTimers(form);
             IntPtr handle = form.Handle;   // Invoke needs it
             Directory.CreateDirectory(store);
             Persistent p = Config(form).persistent;
@@ -217,7 +211,7 @@ namespace CyvaRex.Tests
                     p.Format = format == TimeFormat.H24 ? format : (hour >= 12 ? TimeFormat.PM : TimeFormat.AM);
                     p.Hour = hour;
                     var dialog = new ConfigureTimeForm();
-                    f.GetType().GetField("configureTimeForm", Any).SetValue(f, dialog);
+                    Set(f, "configureTimeForm", dialog);
                     Call(f, "SyncTimeWithConfig", true);
                     dialog.SetTimeFormat();
                     dialog.SetTime(p.Hour, p.Minute, p.Second, p.Year, p.Month, p.Day);

@@ -5,11 +5,11 @@ using System.IO;
 using System.Linq;
 using System.Messaging;
 using System.Net.Sockets;
-using System.Reflection;
 using System.Windows.Forms;
 using MySql.Data.MySqlClient;
 using TestKit;
 using Xunit;
+using static CyvaRex.Tests.FormAccess;
 
 namespace CyvaRex.Tests
 {
@@ -51,19 +51,13 @@ namespace CyvaRex.Tests
     public class IOTests : IClassFixture<IOStandIns>
     {
         const string Local = "server=localhost;database=infinite;password=YOUR_PASSWORD;username=root";
-        const BindingFlags Any = BindingFlags.NonPublic | BindingFlags.Instance;
-
-        static T Get<T>(object form, string name) { return (T)form.GetType().GetField(name, Any).GetValue(form); }
-        static void Set(object form, string name, object value) { form.GetType().GetField(name, Any).SetValue(form, value); }
-        static void Call(object form, string method) { form.GetType().GetMethod(method, Any).Invoke(form, new object[] { form, EventArgs.Empty }); }
         static CheckBox Box(object form, string name) { return Get<CheckBox>(form, name); }
 
         // A form with its timers stopped (the tests drive them) and the tests' stand-ins configured.
         static ViewImageForm NewForm(bool connect)
         {
             var form = new ViewImageForm();
-            foreach (var t in new[] { "timerRemoteCommand", "timerMultiple", "timerModbusIOCard", "timerMillis", "timerImageMgr" })
-                Get<Timer>(form, t).Enabled = false;
+            StopTimers(form);
             Set(form, "strMachineSoftwarePort", IOStandIns.MachinePort);
             if (connect)
             {
@@ -135,7 +129,7 @@ namespace CyvaRex.Tests
                 foreach (int value in new[] { 0, 1, 2, 4, 8, 16, 32, 64, 128, 255 })
                 {
                     Outputs(form, value);
-                    form.GetType().GetMethod("BuildOutputBinary", Any).Invoke(form, null);
+                    Call(form, "BuildOutputBinary");
                     Assert.Equal(value.ToString(), Get<TextBox>(form, "txtValueOut").Text);
                 }
             }

@@ -1,10 +1,10 @@
 using System;
 using System.Configuration;
 using System.Diagnostics;
-using System.Reflection;
 using MySql.Data.MySqlClient;
 using TestKit;
 using Xunit;
+using static CyvaRex.Tests.FormAccess;
 
 namespace CyvaRex.Tests
 {
@@ -19,11 +19,6 @@ namespace CyvaRex.Tests
                 cn.Open();
                 return (long)new MySqlCommand("select count(*) from tbl_mac_process_logs where mac_id = 'val machineid'", cn).ExecuteScalar();
             }
-        }
-
-        static void Call(object form, string method)
-        {
-            form.GetType().GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(form, new object[] { form, EventArgs.Empty });
         }
 
         [Fact]
