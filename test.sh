@@ -27,15 +27,34 @@ passed=0; failed=0; broken=0
 for dll in $TESTS; do
   dir=$(dirname "$dll"); name=$(basename "$dll")
   rm -f "$dir/results.xml"
-  # A process that used System.Messaging may not exit after its Main returns: the runner writes
-  # its results first, so a run that outlives its time is ended and its results still read.
   # A fresh HOME gives Mono's file dialogs a fresh last-used folder.
   mkdir -p "$CDRIVE_ROOT/home"
-  (cd "$dir" && HOME="$CDRIVE_ROOT/home" LD_PRELOAD="$ROOT/stubs/cdrive/libcdrive.so" timeout -k 5 1200 \
-     xvfb-run -a -s "-screen 0 1400x900x24" mono "$RUNNER" "$name" -noshadow -xml results.xml) || true
+  log="$CDRIVE_ROOT/$name.log"
+  (cd "$dir" && HOME="$CDRIVE_ROOT/home" LD_PRELOAD="$ROOT/stubs/cdrive/libcdrive.so" \
+     xvfb-run -a -s "-screen 0 1400x900x24" timeout -k 5 1200 mono "$RUNNER" "$name" -noshadow -verbose -xml results.xml) > "$log" 2>&1 &
+  run=$!
+  # The runner writes its results only after it has unloaded the tests' AppDomain, and under Mono
+  # that unload can wait for ever on a thread that does not abort. A run whose tests have all
+  # finished gets a minute for it; then it is ended and its counts are read from the runner's own
+  # lines.
+  waited=0
+  while kill -0 $run 2>/dev/null; do
+    sleep 1
+    if grep -q "^  Finished: " "$log"; then waited=$((waited + 1)); fi
+    if [ $waited -ge 60 ]; then
+      pkill -KILL -f "^mono .*xunit.console.exe $name" || true
+    fi
+  done
+  wait $run || true
+  grep -v '\[STARTING\]' "$log" || true
   if [ -f "$dir/results.xml" ]; then
     p=$(grep -o '<assembly [^>]*' "$dir/results.xml" | grep -o ' passed="[0-9]*"' | grep -o '[0-9]*')
     f=$(grep -o '<assembly [^>]*' "$dir/results.xml" | grep -o ' failed="[0-9]*"' | grep -o '[0-9]*')
+    passed=$((passed + p)); failed=$((failed + f))
+  elif grep -q "^  Finished: " "$log"; then
+    f=$(grep -c '\[FAIL\]$' "$log" || true)
+    p=$(( $(grep -c '\[FINISHED\] Time:' "$log" || true) - f ))
+    echo "$name: results read from the runner's lines: $p passed, $f failed"
     passed=$((passed + p)); failed=$((failed + f))
   else
     echo "$name: no results"; broken=$((broken + 1))

@@ -129,10 +129,11 @@ namespace CyvaRex.Tests
             Assert.NotNull(Get<Bitmap>(f, "OriginalImage"));
             Assert.Equal(remote + 1, Tree(f).Nodes[1].Nodes.Count);
 
-            // Selecting the new remote picture fetches it from the device; nothing is saved.
+            // Selecting the new remote picture fetches it from the device; nothing is saved. The
+            // worker must be done before the form goes, or its Invoke fails into a message box.
             Tree(f).SelectedNode = Tree(f).Nodes[1].Nodes[remote];
             Assert.Null(Get<Bitmap>(f, "OriginalImage"));
-            Assert.True(Pump.Until(() => Get<Bitmap>(f, "OriginalImage") != null, 10000));
+            Assert.True(Pump.Until(() => Get<Bitmap>(f, "OriginalImage") != null && !Get<System.ComponentModel.BackgroundWorker>(f, "backgroundWorker2").IsBusy, 10000));
             Assert.Equal(new Size(640, 480), Get<Bitmap>(f, "OriginalImage").Size);
             Assert.Single(Stored());
             Assert.Empty(Dialogs.Shown);
