@@ -47,15 +47,7 @@ CREATE TABLE IF NOT EXISTS box_cloud_db.tbl_mac_process_logs (
 );
 
 -- 004 (Process)
-CREATE TABLE IF NOT EXISTS sensor_data.tbl_alarm (
-  id INT AUTO_INCREMENT PRIMARY KEY,
-  alarm_code VARCHAR(255),
-  alarm TEXT,
-  file VARCHAR(255),
-  date DATE,
-  time TIME,
-  data TEXT
-);
+CREATE TABLE IF NOT EXISTS sensor_data.tbl_alarm LIKE infinite.tbl_alarm;
 
 ALTER USER root@localhost IDENTIFIED VIA unix_socket OR mysql_native_password USING PASSWORD('YOUR_PASSWORD');
 CREATE USER IF NOT EXISTS 'box_cloud_user'@'localhost' IDENTIFIED BY '<DB_PASSWORD>';

@@ -118,9 +118,10 @@ namespace CyvaRex.Tests
         {
             var f = NewForm(true);
             int remote = Tree(f).Nodes[1].Nodes.Count;
+            var worker = Get<System.ComponentModel.BackgroundWorker>(f, "backgroundWorker2");
 
             Call(f, "TakeSnapshot");
-            Assert.True(Pump.Until(() => Stored().Length == 1 && !Get<System.ComponentModel.BackgroundWorker>(f, "backgroundWorker2").IsBusy, 10000));
+            Assert.True(Pump.Until(() => Stored().Length == 1 && !worker.IsBusy, 10000));
             string file = Stored()[0];
             Assert.EndsWith("_ttyUSB7.jpg", file);
             using (var image = Image.FromFile(file))
@@ -133,7 +134,7 @@ namespace CyvaRex.Tests
             // worker must be done before the form goes, or its Invoke fails into a message box.
             Tree(f).SelectedNode = Tree(f).Nodes[1].Nodes[remote];
             Assert.Null(Get<Bitmap>(f, "OriginalImage"));
-            Assert.True(Pump.Until(() => Get<Bitmap>(f, "OriginalImage") != null && !Get<System.ComponentModel.BackgroundWorker>(f, "backgroundWorker2").IsBusy, 10000));
+            Assert.True(Pump.Until(() => Get<Bitmap>(f, "OriginalImage") != null && !worker.IsBusy, 10000));
             Assert.Equal(new Size(640, 480), Get<Bitmap>(f, "OriginalImage").Size);
             Assert.Single(Stored());
             Assert.Empty(Dialogs.Shown);
