@@ -276,8 +276,7 @@ Public Class transpPrivewForm
     End Sub
 
     ''' <summary>
-    ''' Stretches the whole of src into a w x h bitmap and writes it as a JPEG at quality 60. It
-    ''' disposes src, so passing a control's Image leaves that control holding a disposed image. No
+    ''' Stretches the whole of src into a w x h bitmap and writes it as a JPEG at quality 60. No
     ''' path sets the return value, so callers get False.
     ''' </summary>
     Public Function SavePhoto(ByVal src As Image, ByVal dest As String, ByVal w As Integer, ByVal h As Integer) As Boolean
@@ -316,7 +315,6 @@ Public Class transpPrivewForm
             bmPhoto.Save(dest, jgpEncoder, myEncoderParameters)
 
             bmPhoto.Dispose()
-            imgPhoto.Dispose()
 
         Catch ex As Exception
         End Try

@@ -98,7 +98,7 @@ Public Class CropTests
     End Sub
 
     <Fact>
-    Public Sub S_SavesThePreviewAsAJpegOfTheCropSize()
+    Public Sub S_SavesThePreviewAsAJpegOfTheCropSize_AndCreateStillSavesItAfter()
         Dim jpg = Path.Combine(Picked, "save.jpg")
         Drag(20, 30, 120, 70)
         form.resizingTrackBar.Value = 2
@@ -108,6 +108,14 @@ Public Class CropTests
             Assert.Equal(ImageFormat.Jpeg, img.RawFormat)
             Assert.Equal(New Size(100, 40), img.Size)
         End Using
+        ' S leaves the preview whole, so Create can still draw from it.
+        Dim before = Directory.GetFiles("C:\Infinite\Alarm\", "Alarm_*.jpg")
+        Handler("Button2_Click_1")
+        Dim made = Directory.GetFiles("C:\Infinite\Alarm\", "Alarm_*.jpg").Except(before).Single()
+        Using img = Image.FromFile(made)
+            Assert.Equal(New Size(300, 120), img.Size)
+        End Using
+        File.Delete(made)
     End Sub
 
     <Fact>
