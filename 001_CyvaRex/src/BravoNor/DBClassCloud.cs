@@ -1,3 +1,4 @@
+using System;
 using System.Data;
 using MySql.Data.MySqlClient;
 
@@ -12,13 +13,13 @@ namespace BravoNor
 
         public void RunInsertDeleteUpdateQry(string sql)
         {
-            // Opening an already open connection throws, so the error is swallowed and the command
-            // runs on whichever connection state exists.
-            try { cn.Open(); } catch { }
+            // Opening an already open connection throws, so that error is swallowed and the command
+            // runs on the open connection; any other Open failure goes to the caller.
+            try { cn.Open(); } catch (InvalidOperationException) { }
             cmd.Connection = cn;
             cmd.CommandText = sql;
-            cmd.ExecuteNonQuery();
-            try { cn.Close(); } catch { }
+            try { cmd.ExecuteNonQuery(); }
+            finally { try { cn.Close(); } catch { } }
         }
 
         public DataTable GetRecords(string sql)

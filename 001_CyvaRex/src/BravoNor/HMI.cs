@@ -15,14 +15,20 @@ namespace BravoNor
 
       ModbusClient modbusClient = new ModbusClient(CyvaRex.Variables.strHMIIP, CyvaRex.Variables.intHMIPort);
       modbusClient.Connect();
-      int[] registers = modbusClient.ReadHoldingRegisters(CyvaRex.Variables.intHMIRegStart, CyvaRex.Variables.intHMIRegQty);
-      for (int i = 0; i < registers.Length; i++)
+      try
         {
-        // Each pass overwrites the shared value, so only the last register read remains.
-        CyvaRex.Variables.intHoldingRegister = registers[i];
+        int[] registers = modbusClient.ReadHoldingRegisters(CyvaRex.Variables.intHMIRegStart, CyvaRex.Variables.intHMIRegQty);
+        for (int i = 0; i < registers.Length; i++)
+          {
+          // Each pass overwrites the shared value, so only the last register read remains.
+          CyvaRex.Variables.intHoldingRegister = registers[i];
+          }
+        intReturn = registers;
         }
-      intReturn = registers;
-      modbusClient.Disconnect();
+      finally
+        {
+        modbusClient.Disconnect();
+        }
 
       return intReturn;
       }
@@ -33,27 +39,33 @@ namespace BravoNor
       String strResult = "";
       ModbusClient modbusClient = new ModbusClient(CyvaRex.Variables.strHMIIP, CyvaRex.Variables.intHMIPort);
       modbusClient.Connect();
-      bool[] registers = modbusClient.ReadCoils(CyvaRex.Variables.intHMIProcessStateRegStart, CyvaRex.Variables.intHMIProcessStateRegQty);
-      // Walks from the last coil down to index zero.
-      while (intCounter > -1)
+      try
         {
-        if (Convert.ToBoolean(registers[intCounter]))
+        bool[] registers = modbusClient.ReadCoils(CyvaRex.Variables.intHMIProcessStateRegStart, CyvaRex.Variables.intHMIProcessStateRegQty);
+        // Walks from the last coil down to index zero.
+        while (intCounter > -1)
           {
-          strResult += "1";
-          }
-        else
-          {
-          strResult += "0";
-          }
+          if (Convert.ToBoolean(registers[intCounter]))
+            {
+            strResult += "1";
+            }
+          else
+            {
+            strResult += "0";
+            }
 
-        intCounter--;
+          intCounter--;
+          }
+        // Bits were appended from the highest coil index down, so the last coil read is the most
+        // significant bit. Example: coils [1,0,1,1] give "1101", which is 13. More than 32 coils
+        // overflow Int32, and a quantity of zero leaves an empty string, which the conversion
+        // rejects.
+        intReturn = Convert.ToInt32(strResult, 2);
         }
-      // Bits were appended from the highest coil index down, so the last coil read is the most
-      // significant bit. Example: coils [1,0,1,1] give "1101", which is 13. More than 32 coils
-      // overflow Int32, and a quantity of zero leaves an empty string, which the conversion
-      // rejects.
-      intReturn = Convert.ToInt32(strResult, 2);
-      modbusClient.Disconnect();
+      finally
+        {
+        modbusClient.Disconnect();
+        }
 
       return intReturn;
       }

@@ -1,3 +1,4 @@
+using System;
 using MySql.Data.MySqlClient;
 using System.Data;
 
@@ -18,23 +19,29 @@ namespace CyvaRex
         {
             try
             {
-                // An Open failure is ignored, including when the connection is already open, so
-                // the statement still runs on whatever state the shared connection is in.
+                // Only an already open connection is let pass; any other Open failure goes to the
+                // caller.
                 cn.Open();
             }
-            catch
+            catch (InvalidOperationException)
             {
             }
 
             cmd.Connection = cn;
             cmd.CommandText = sql;
-            cmd.ExecuteNonQuery();
             try
             {
-                cn.Close();
+                cmd.ExecuteNonQuery();
             }
-            catch
+            finally
             {
+                try
+                {
+                    cn.Close();
+                }
+                catch
+                {
+                }
             }
         }
         public DataTable GetRecords(string sql)

@@ -793,7 +793,11 @@ namespace CyvaRex
 					Control.CheckForIllegalCrossThreadCalls = false;
 
 					// RemoteFile must be set before the worker starts, since that is the ID the
-					// background load uses.
+					// background load uses: a load still running is let finish first, and a node
+					// selected meanwhile has loaded its own picture.
+					while (backgroundWorker2.IsBusy)
+					{ Application.DoEvents(); System.Threading.Thread.Sleep(10); }
+					if (treeView1.SelectedNode != tn) return;
 					RemoteFile = remoteID;
 					this.Text = "BravoNor - " + tn.Text;
 					backgroundWorker2.RunWorkerAsync();
@@ -982,6 +986,7 @@ namespace CyvaRex
 							frm.textBox4.Text = "N/A";
 
 						frm.ShowDialog();
+						frm.Dispose();
 					}
 				}
 				else

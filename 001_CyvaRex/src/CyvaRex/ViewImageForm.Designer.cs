@@ -234,14 +234,14 @@ namespace CyvaRex
         {
             string strContent1;
 
-            strContent1 = "\"screenprintlog\": [{\"date\": \"" + DateTime.Now.ToString("yyyy-MM-dd");
-            strContent1 = strContent1 + "\", \"time\": \"" + DateTime.Now.ToString("HH: mm:ss");
+            strContent1 = "{\"screenprintlog\": [{\"date\": \"" + DateTime.Now.ToString("yyyy-MM-dd");
+            strContent1 = strContent1 + "\", \"time\": \"" + DateTime.Now.ToString("HH:mm:ss");
             strContent1 = strContent1 + "\",\"machineid\": \"" + machineid + "";
             strContent1 = strContent1 + "\",\"recipe\": \"" + recipefilename + "";
             strContent1 = strContent1 + "\",\"qty\": \"" + qty + "";
             strContent1 = strContent1 + "\",\"rejects\": \"" + qtyreject + "";
             strContent1 = strContent1 + "\",\"cycletime\": \"" + cycletime + "";
-            strContent1 = strContent1 + "\",\"substatus\": \"" + substatus + "\",}]";
+            strContent1 = strContent1 + "\",\"substatus\": \"" + substatus + "\"}]}";
             clientSub.Publish(strMQTTtopic, System.Text.Encoding.UTF8.GetBytes(strContent1),
                         2,
                         false);
@@ -267,20 +267,6 @@ namespace CyvaRex
             strSQL = strSQL + "'" + DateTime.Now.ToString("yyyy-MM-dd") + "', ";
             strSQL = strSQL + "'" + DateTime.Now.ToString("HH:mm:ss") + "') ";
             objDBClassCloud.RunInsertDeleteUpdateQry(strSQL);
-
-            string strContent1;
-
-            strContent1 = "\"screenprintlog\": [{\"date\": \"" + DateTime.Now.ToString("yyyy-MM-dd");
-            strContent1 = strContent1 + "\", \"time\": \"" + DateTime.Now.ToString("HH: mm:ss");
-            strContent1 = strContent1 + "\",\"machineid\": \"" + machineid + "";
-            strContent1 = strContent1 + "\",\"recipe\": \"" + recipefilename + "";
-            strContent1 = strContent1 + "\",\"qty\": \"" + qty + "";
-            strContent1 = strContent1 + "\",\"rejects\": \"" + qtyreject + "";
-            strContent1 = strContent1 + "\",\"cycletime\": \"" + cycletime + "";
-            strContent1 = strContent1 + "\",\"substatus\": \"" + substatus + "\",}]";
-            clientSub.Publish(strMQTTtopic, System.Text.Encoding.UTF8.GetBytes(strContent1),
-                        2,
-                        false);
         }
     }
 }

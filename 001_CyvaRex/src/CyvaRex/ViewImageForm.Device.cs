@@ -116,7 +116,7 @@ namespace CyvaRex
             catch (Exception oEx)
             {
                 lblErrorMessage.Text = oEx.Message + " " + oEx.StackTrace;
-                File.AppendAllText(@"C:\Infinite\err.txt", DateTime.Now.ToString("yyyy-MM-dd_HH:mm:ss:ff") + oEx.Message + " " + oEx.StackTrace + "\n");
+                try { File.AppendAllText(@"C:\Infinite\err.txt", DateTime.Now.ToString("yyyy-MM-dd_HH:mm:ss:ff") + oEx.Message + " " + oEx.StackTrace + "\n"); } catch { }
             }
         }
 

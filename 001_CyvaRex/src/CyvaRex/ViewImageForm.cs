@@ -738,14 +738,16 @@ private void TakeSnapshot()
 	try
 	{
 		Control.CheckForIllegalCrossThreadCalls = false;
-		// RemoteFile is reset before the worker starts so that the snapshot starts from 0.
-		RemoteFile = 0;
+		// RemoteFile is reset before the worker starts so that the snapshot starts from 0. A busy
+		// worker keeps the RemoteFile it fetches, and RunWorkerAsync refuses the snapshot.
+		if (!backgroundWorker2.IsBusy)
+			RemoteFile = 0;
 		backgroundWorker2.RunWorkerAsync();
 	}
 	catch (Exception oEx)
 	{
 		lblErrorMessage.Text = oEx.Message + " " + oEx.StackTrace;
-		File.AppendAllText(@"C:\Infinite\err.txt", DateTime.Now.ToString("yyyy-MM-dd_HH:mm:ss:ff") + oEx.Message + " " + oEx.StackTrace + "\n");
+		try { File.AppendAllText(@"C:\Infinite\err.txt", DateTime.Now.ToString("yyyy-MM-dd_HH:mm:ss:ff") + oEx.Message + " " + oEx.StackTrace + "\n"); } catch { }
 	}
 }
 
@@ -810,7 +812,7 @@ private void CloseSerial()
 	catch (Exception oEx)
 	{
 		lblErrorMessage.Text = oEx.Message + " " + oEx.StackTrace;
-		File.AppendAllText(@"C:\Infinite\err.txt", DateTime.Now.ToString("yyyy-MM-dd_HH:mm:ss:ff") + oEx.Message + " " + oEx.StackTrace + "\n");
+		try { File.AppendAllText(@"C:\Infinite\err.txt", DateTime.Now.ToString("yyyy-MM-dd_HH:mm:ss:ff") + oEx.Message + " " + oEx.StackTrace + "\n"); } catch { }
 	}
 }
 		
@@ -857,7 +859,7 @@ private string ConcatenateConfig()
 	catch (Exception oEx)
 	{
 		lblErrorMessage.Text = oEx.Message + " " + oEx.StackTrace;
-		File.AppendAllText(@"C:\Infinite\err.txt", DateTime.Now.ToString("yyyy-MM-dd_HH:mm:ss:ff") + oEx.Message + " " + oEx.StackTrace + "\n");
+		try { File.AppendAllText(@"C:\Infinite\err.txt", DateTime.Now.ToString("yyyy-MM-dd_HH:mm:ss:ff") + oEx.Message + " " + oEx.StackTrace + "\n"); } catch { }
 		return string.Empty;
 	}
 }
@@ -867,6 +869,8 @@ private string ConcatenateTime()
 	try
 	{
 		string Result = string.Empty;
+		// The clock is read once, so the fields sent all belong to the same moment.
+		DateTime Now = DateTime.Now;
 
 		int Hr;
 		// The hour is worked out first because the Format line, which depends on it, is written
@@ -874,7 +878,7 @@ private string ConcatenateTime()
 		if (config.persistent.ManualTime)
 			Hr = config.persistent.Hour;
 		else
-			Hr = DateTime.Now.Hour;
+			Hr = Now.Hour;
 
 		if (config.persistent.Format == TimeFormat.H24)
 			Result += "Format=24\r\n";
@@ -907,14 +911,12 @@ private string ConcatenateTime()
 		}
 		else
 		{
-			// Each DateTime.Now read is separate, so a minute or day boundary crossed while the
-			// string is built can give fields that do not match.
-			Result += "Year=" + DateTime.Now.Year.ToString() + "\r\n";
-			Result += "Month=" + DateTime.Now.Month.ToString() + "\r\n";
-			Result += "Day=" + DateTime.Now.Day.ToString() + "\r\n";
+			Result += "Year=" + Now.Year.ToString() + "\r\n";
+			Result += "Month=" + Now.Month.ToString() + "\r\n";
+			Result += "Day=" + Now.Day.ToString() + "\r\n";
 			Result += "Hour=" + Hr.ToString() + "\r\n";
-			Result += "Minute=" + DateTime.Now.Minute.ToString() + "\r\n";
-			Result += "Second=" + DateTime.Now.Second.ToString() + "\r\n";
+			Result += "Minute=" + Now.Minute.ToString() + "\r\n";
+			Result += "Second=" + Now.Second.ToString() + "\r\n";
 		}
 
 		return Result;
@@ -981,7 +983,7 @@ private void SyncPreferencesWithConfig(bool DialogWithConfig)
 	catch (Exception oEx)
 	{
 		lblErrorMessage.Text = oEx.Message + " " + oEx.StackTrace;
-		File.AppendAllText(@"C:\Infinite\err.txt", DateTime.Now.ToString("yyyy-MM-dd_HH:mm:ss:ff") + oEx.Message + " " + oEx.StackTrace + "\n");
+		try { File.AppendAllText(@"C:\Infinite\err.txt", DateTime.Now.ToString("yyyy-MM-dd_HH:mm:ss:ff") + oEx.Message + " " + oEx.StackTrace + "\n"); } catch { }
 	}
 }
     }

@@ -140,6 +140,48 @@ namespace CyvaRex.Tests
             Assert.Empty(Dialogs.Shown);
         }
 
+        /// <summary>
+        /// While the worker still fetches a picture, selecting another remote picture fetches that one
+        /// once the first is done; a snapshot asked for meanwhile is refused on the error line, also
+        /// where the error log's folder C:\Infinite is missing.
+        /// </summary>
+        [Fact]
+        public void ASecondRequestWhileAPictureIsFetchedWaitsOrIsRefused()
+        {
+            var f = NewForm(true);
+            var worker = Get<System.ComponentModel.BackgroundWorker>(f, "backgroundWorker2");
+            for (int i = 0; i < 2; i++)
+            {
+                Call(f, "TakeSnapshot");
+                Assert.True(Pump.Until(() => !worker.IsBusy, 10000));
+            }
+            int n = Tree(f).Nodes[1].Nodes.Count;
+
+            Tree(f).SelectedNode = Tree(f).Nodes[1].Nodes[n - 2];
+            Assert.True(worker.IsBusy);
+            Tree(f).SelectedNode = Tree(f).Nodes[1].Nodes[n - 1];
+            Assert.True(Pump.Until(() => Get<Bitmap>(f, "OriginalImage") != null && !worker.IsBusy, 10000));
+            Assert.Empty(Dialogs.Shown);
+            Bitmap shown = Get<Bitmap>(f, "OriginalImage");
+            using (var last = new Bitmap(Stored().OrderBy(x => x).Last()))
+                Assert.True(Enumerable.Range(0, 480).All(y => Enumerable.Range(0, 640).All(x => shown.GetPixel(x, y) == last.GetPixel(x, y))));
+
+            string infinite = Path.Combine(Environment.GetEnvironmentVariable("CDRIVE_ROOT"), "Infinite");
+            Directory.Move(infinite, infinite + ".away");
+            try
+            {
+                Tree(f).SelectedNode = Tree(f).Nodes[1].Nodes[n - 2];
+                Call(f, "TakeSnapshot");
+            }
+            finally
+            {
+                Pump.Until(() => !worker.IsBusy, 10000);
+                Directory.Move(infinite + ".away", infinite);
+            }
+            Assert.Contains("busy", Get<Label>(f, "lblErrorMessage").Text);
+            Assert.Equal(2, Stored().Length);
+        }
+
         [Fact]
         public void PicturesTheDeviceCapturesByItselfLandInTheStore()
         {

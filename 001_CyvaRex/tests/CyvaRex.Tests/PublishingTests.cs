@@ -21,11 +21,12 @@ namespace CyvaRex.Tests
             }
         }
 
+        /// <summary>One tick publishes the log once, as one JSON object, with the time as the database has it.</summary>
         [Fact]
-        public void OneTickPublishesTheProcessLogAndInsertsItIntoTheCloudTable()
+        public void OneTickPublishesTheProcessLogOnceAndInsertsItIntoTheCloudTable()
         {
             var sub = Process.Start(new ProcessStartInfo("mosquitto_sub",
-                "-h " + ConfigurationManager.AppSettings["MqttBroker"] + " -t " + ConfigurationManager.AppSettings["MqttTopic"] + " -C 2 -W 20")
+                "-h " + ConfigurationManager.AppSettings["MqttBroker"] + " -t " + ConfigurationManager.AppSettings["MqttTopic"] + " -C 2 -W 8")
                 { UseShellExecute = false, RedirectStandardOutput = true });
             System.Threading.Thread.Sleep(1000);
             long before = CountLogs();
@@ -39,8 +40,9 @@ namespace CyvaRex.Tests
 
             string received = sub.StandardOutput.ReadToEnd();
             sub.WaitForExit();
-            Assert.Equal(2, received.Split(new[] { "\"screenprintlog\"" }, StringSplitOptions.None).Length - 1);
-            Assert.Contains("\"machineid\": \"val machineid\"", received);
+            string[] messages = received.Split(new[] { '\n' }, StringSplitOptions.RemoveEmptyEntries);
+            Assert.Single(messages);
+            Assert.Matches(@"^\{""screenprintlog"": \[\{""date"": ""\d{4}-\d\d-\d\d"", ""time"": ""\d\d:\d\d:\d\d"",""machineid"": ""val machineid"",.*,""substatus"": ""val substatus""\}\]\}$", messages[0]);
             Assert.Equal(before + 1, CountLogs());
         }
     }
