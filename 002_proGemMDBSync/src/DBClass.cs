@@ -39,15 +39,20 @@ namespace proGemMDBSync
 
             cmd.CommandText = sql;
 
-            cmd.ExecuteNonQuery();
-
             try
             {
-                cn.Close();
+                cmd.ExecuteNonQuery();
             }
-            catch
+            finally
             {
+                try
+                {
+                    cn.Close();
+                }
+                catch
+                {
 
+                }
             }
             string dtStr = DateTime.Now.ToString("T");
 

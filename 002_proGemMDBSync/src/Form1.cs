@@ -140,8 +140,14 @@ namespace proGemMDBSync
                 cmd.Parameters.AddWithValue("@alm_name", strAlarmCode);
                 cmd.Parameters.AddWithValue("@alm_text", strAlarmText);
             }
-            cmd.ExecuteNonQuery();
-            con.Close();
+            try
+            {
+                cmd.ExecuteNonQuery();
+            }
+            finally
+            {
+                con.Close();
+            }
         }
     }
 
