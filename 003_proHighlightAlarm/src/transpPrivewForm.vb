@@ -32,6 +32,7 @@ Public Class transpPrivewForm
 
             PictureBox1.Image = cropBitmap
             bm_source = New Bitmap(PictureBox1.Image)
+            Dim bm_old As Bitmap = bm_dest
 
             ' With the designer's default range of 0 to 10, a value of 0 gives a zero-sized
             ' bitmap, which throws and is swallowed. For example, a 192x20 crop at value 3 becomes
@@ -41,7 +42,10 @@ Public Class transpPrivewForm
             Dim gr_dest As Graphics = Graphics.FromImage(bm_dest)
 
             gr_dest.DrawImage(bm_source, 0, 0, bm_dest.Width + i, bm_dest.Height + i)
+            gr_dest.Dispose()
+            bm_source.Dispose()
             Me.PreviewPictureBox.Image = bm_dest
+            If bm_old IsNot Nothing Then bm_old.Dispose()
             tempCnt = True
         Catch ex As Exception
 
@@ -78,7 +82,9 @@ Public Class transpPrivewForm
                 ' Dragging left or up gives a negative width or height.
                 cropWidth = e.X - cropX
                 cropHeight = e.Y - cropY
-                Me.crobPictureBox.CreateGraphics().DrawRectangle(cropPen, cropX, cropY, cropWidth, cropHeight)
+                Using gr As Graphics = Me.crobPictureBox.CreateGraphics()
+                    gr.DrawRectangle(cropPen, cropX, cropY, cropWidth, cropHeight)
+                End Using
                 Me.txtSize.Text = cropWidth & " " & cropHeight
 
                 Me.txtCW.Text = cropWidth
@@ -95,10 +101,9 @@ Public Class transpPrivewForm
         Try
             Me.Cursor = Cursors.Default
             Try
-                ' Only the width is checked. A zero or negative height makes New Bitmap throw, the
-                ' inner Catch swallows it, and the ini write is skipped, but the XML settings
-                ' below are still written from the text boxes.
-                If cropWidth < 1 Then Exit Sub
+                ' A drag leftwards or upwards, with no width or height, makes no crop and changes
+                ' neither the ini nor the XML settings.
+                If cropWidth < 1 OrElse cropHeight < 1 Then Exit Sub
                 Dim sourceRec As New Rectangle(cropX, cropY, cropWidth, cropHeight)
                 ' The source is resampled to the picture box's client size so that mouse
                 ' coordinates, taken over the stretched image, index this bitmap directly. The
@@ -110,6 +115,8 @@ Public Class transpPrivewForm
                 g.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
                 g.CompositingQuality = Drawing2D.CompositingQuality.HighQuality
                 g.DrawImage(sourceBitmap, 0, 0, sourceRec, GraphicsUnit.Pixel)
+                g.Dispose()
+                sourceBitmap.Dispose()
                 Me.PreviewPictureBox.Image = cropBitmap
 
 
@@ -124,17 +131,17 @@ Public Class transpPrivewForm
                 End Using
                 MsgBox("Config File Generated.", , "")
             Catch ex As Exception
-
+                MsgBox("Config File not Generated: " & ex.Message, , "")
             End Try
         Catch ex As Exception
 
         End Try
-        ' This runs after both Try blocks, so it is reached after a swallowed error. It is not
-        ' reached when the width check exits the Sub early.
+        ' This runs after both Try blocks, so it is reached after a caught error. It is not
+        ' reached when the size check exits the Sub early.
         Dim m_Setting As New Config
-        Dim reader3 = New StreamReader("C:\ProgramData\Infinite\Settings.xml")
-        m_Setting.persistent = New System.Xml.Serialization.XmlSerializer(m_Setting.persistent.GetType).Deserialize(reader3)
-        reader3.Close()
+        Using reader3 = New StreamReader("C:\ProgramData\Infinite\Settings.xml")
+            m_Setting.persistent = New System.Xml.Serialization.XmlSerializer(m_Setting.persistent.GetType).Deserialize(reader3)
+        End Using
         m_Setting.persistent.AutoForceWidth = True
         m_Setting.persistent.AutoForceHeight = True
         m_Setting.persistent.AutoTopMargin = True
@@ -215,24 +222,26 @@ Public Class transpPrivewForm
         Dim m_Setting As New Config
         m_Setting.UserSettingsFolder = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + "\Infinite\"
 
-        Dim reader2 = New StreamReader("C:\ProgramData\Infinite\Settings.xml")
-        Dim Serial2 = New System.Xml.Serialization.XmlSerializer(m_Setting.persistent.GetType)
-        m_Setting.persistent = Serial2.Deserialize(reader2)
-        reader2.Close()
+        Using reader2 = New StreamReader("C:\ProgramData\Infinite\Settings.xml")
+            Dim Serial2 = New System.Xml.Serialization.XmlSerializer(m_Setting.persistent.GetType)
+            m_Setting.persistent = Serial2.Deserialize(reader2)
+        End Using
 
         Dim folder As DirectoryInfo = New DirectoryInfo("C:\Infinite\RawAlarm\")
         For Each bmpFile As FileInfo In folder.GetFiles("*.bmp")
             Me.lstFile.Items.Add(bmpFile.Name)
         Next
         Dim strFileName As String
-        ' This takes the last file in GetFiles order. An empty folder makes the index -1, which
-        ' throws during Load.
-        strFileName = Me.lstFile.Items(Me.lstFile.Items.Count - 1).ToString
-        Dim strFileFullPath As String = "C:\Infinite\RawAlarm\" & strFileName
-        ' Each box gets its own Image.FromFile instance, so the file stays locked until those
-        ' images are disposed.
-        Me.PreviewPictureBox.Image = Image.FromFile(strFileFullPath)
-        Me.crobPictureBox.Image = Image.FromFile(strFileFullPath)
+        ' This takes the last file in GetFiles order. With no bitmap in the folder both boxes
+        ' stay empty.
+        If Me.lstFile.Items.Count > 0 Then
+            strFileName = Me.lstFile.Items(Me.lstFile.Items.Count - 1).ToString
+            Dim strFileFullPath As String = "C:\Infinite\RawAlarm\" & strFileName
+            ' Each box gets its own Image.FromFile instance, so the file stays locked until those
+            ' images are disposed.
+            Me.PreviewPictureBox.Image = Image.FromFile(strFileFullPath)
+            Me.crobPictureBox.Image = Image.FromFile(strFileFullPath)
+        End If
         ' Production mode crops using the saved ini coordinates, saves the enlarged JPEG, and then
         ' End terminates the whole process without closing the form normally.
         If strlRunMode = "Production" Then
@@ -276,47 +285,50 @@ Public Class transpPrivewForm
     End Sub
 
     ''' <summary>
-    ''' Stretches the whole of src into a w x h bitmap and writes it as a JPEG at quality 60. No
-    ''' path sets the return value, so callers get False.
+    ''' Stretches the whole of src into a w x h bitmap and writes it as a JPEG at quality 60.
+    ''' Returns True once it is written; a failure is thrown to the caller.
     ''' </summary>
     Public Function SavePhoto(ByVal src As Image, ByVal dest As String, ByVal w As Integer, ByVal h As Integer) As Boolean
         Try
 
             Dim imgPhoto As Image = src
 
-            Dim bmPhoto As New Bitmap(w, h)
-            Dim rec As New Rectangle(0, 0, w, bmPhoto.Height)
-            Dim grPhoto As Graphics = Graphics.FromImage(bmPhoto)
-            grPhoto.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
-            grPhoto.CompositingQuality = Drawing2D.CompositingQuality.HighQuality
-            grPhoto.InterpolationMode = Drawing2D.InterpolationMode.High
-            grPhoto.DrawImage(imgPhoto, rec, 0, 0, imgPhoto.Width, imgPhoto.Height, GraphicsUnit.Pixel)
+            Using bmPhoto As New Bitmap(w, h)
+                Dim rec As New Rectangle(0, 0, w, bmPhoto.Height)
+                Using grPhoto As Graphics = Graphics.FromImage(bmPhoto)
+                    grPhoto.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
+                    grPhoto.CompositingQuality = Drawing2D.CompositingQuality.HighQuality
+                    grPhoto.InterpolationMode = Drawing2D.InterpolationMode.High
+                    grPhoto.DrawImage(imgPhoto, rec, 0, 0, imgPhoto.Width, imgPhoto.Height, GraphicsUnit.Pixel)
+                End Using
 
-            Dim jgpEncoder As System.Drawing.Imaging.ImageCodecInfo = Nothing
-            Dim myEncoder As System.Drawing.Imaging.Encoder
-            Dim idx As Integer = 0
+                Dim jgpEncoder As System.Drawing.Imaging.ImageCodecInfo = Nothing
+                Dim myEncoder As System.Drawing.Imaging.Encoder
+                Dim idx As Integer = 0
 
-            Dim imageEnc As ImageCodecInfo() = ImageCodecInfo.GetImageEncoders()
+                Dim imageEnc As ImageCodecInfo() = ImageCodecInfo.GetImageEncoders()
 
-            For idx = 0 To imageEnc.Length - 1
-                ' The encoder is matched by its FormatDescription. If none matches, Save receives
-                ' Nothing and throws, and the error is swallowed.
-                If imageEnc(idx).FormatDescription.Equals("JPEG") Then
-                    jgpEncoder = imageEnc(idx)
-                    Exit For
-                End If
-            Next idx
+                For idx = 0 To imageEnc.Length - 1
+                    ' The encoder is matched by its FormatDescription. If none matches, Save receives
+                    ' Nothing and throws.
+                    If imageEnc(idx).FormatDescription.Equals("JPEG") Then
+                        jgpEncoder = imageEnc(idx)
+                        Exit For
+                    End If
+                Next idx
 
-            myEncoder = System.Drawing.Imaging.Encoder.Quality
-            Dim myEncoderParameters As New EncoderParameters(1)
-            Dim myEncoderParameter As New EncoderParameter(myEncoder, 60L)
-            myEncoderParameters.Param(0) = myEncoderParameter
+                myEncoder = System.Drawing.Imaging.Encoder.Quality
+                Dim myEncoderParameters As New EncoderParameters(1)
+                Dim myEncoderParameter As New EncoderParameter(myEncoder, 60L)
+                myEncoderParameters.Param(0) = myEncoderParameter
 
-            bmPhoto.Save(dest, jgpEncoder, myEncoderParameters)
+                bmPhoto.Save(dest, jgpEncoder, myEncoderParameters)
 
-            bmPhoto.Dispose()
+            End Using
+            Return True
 
         Catch ex As Exception
+            Throw
         End Try
     End Function
 

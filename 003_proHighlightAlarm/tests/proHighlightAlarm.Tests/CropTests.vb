@@ -52,6 +52,19 @@ Public Class CropTests
     End Sub
 
     <Fact>
+    Public Sub Start_WithNoBmpInTheFolder_OpensWithEmptyBoxes()
+        For Each f In Directory.GetFiles("C:\Infinite\RawAlarm\", "*.bmp")
+            File.Delete(f)
+        Next
+        Using empty As New transpPrivewForm()
+            empty.Show()
+            Assert.True(Pump.Until(Function() empty.Visible, 5000))
+            Assert.Empty(empty.lstFile.Items)
+            Assert.Null(empty.crobPictureBox.Image)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Crop_ShowsIt_WritesTheIni_AndTheMarginsIntoSettings()
         File.WriteAllText(Settings, File.ReadAllText(Settings).Replace("<IOPort>COM5</IOPort>", "<IOPort>/dev/ttyUSB1</IOPort>"))
         Assert.Equal({"Config File Generated."}, Drag(20, 30, 120, 70))
@@ -63,21 +76,26 @@ Public Class CropTests
         Assert.Equal({115200, "/dev/ttyUSB1", True}, {p.BaudRate, p.IOPort, p.AutoShiftX})
     End Sub
 
-    ''' <summary>
-    ''' Only the width is checked: dragging leftwards changes nothing, dragging upwards makes no
-    ''' crop and no ini but still writes the text boxes into Settings.xml.
-    ''' </summary>
     <Fact>
-    Public Sub Crop_LeftwardsChangesNothing_UpwardsWritesOnlySettings()
+    Public Sub Crop_LeftwardsOrUpwardsChangesNothing()
         Dim before = File.ReadAllText(Settings)
         Assert.Empty(Drag(200, 100, 150, 140))
-        Assert.False(File.Exists(Ini))
-        Assert.Equal(before, File.ReadAllText(Settings))
-
         Assert.Empty(Drag(200, 100, 260, 80))
         Assert.False(File.Exists(Ini))
-        Dim p = Saved()
-        Assert.Equal({60, -20, 100, 200}, {p.ForceWidth, p.ForceHeight, p.TopMargin, p.LeftMargin})
+        Assert.Equal(before, File.ReadAllText(Settings))
+    End Sub
+
+    <Fact>
+    Public Sub Crop_IniNotWritable_SaysSo()
+        Dim iniPath = Environment.GetEnvironmentVariable("CDRIVE_ROOT") & "/ProgramData/MyInf/system.ini"
+        Directory.CreateDirectory(iniPath)
+        Try
+            Dim shown = Drag(20, 30, 120, 70)
+            Assert.Single(shown)
+            Assert.StartsWith("Config File not Generated: ", shown(0))
+        Finally
+            Directory.Delete(iniPath)
+        End Try
     End Sub
 
     <Fact>
@@ -104,6 +122,7 @@ Public Class CropTests
         form.resizingTrackBar.Value = 2
         Dialogs.Expect(Dialogs.File(jpg, 1))
         Handler("Button1_Click")
+        Assert.True(form.SavePhoto(form.PreviewPictureBox.Image, jpg, 100, 40))
         Using img = Image.FromFile(jpg)
             Assert.Equal(ImageFormat.Jpeg, img.RawFormat)
             Assert.Equal(New Size(100, 40), img.Size)
@@ -119,10 +138,15 @@ Public Class CropTests
     End Sub
 
     <Fact>
-    Public Sub C_EmptiesBothBoxes()
+    Public Sub C_EmptiesBothBoxes_SoSSaysItCannotSave()
         Handler("cropCancelBtn_Click")
         Assert.Null(form.crobPictureBox.Image)
         Assert.Null(form.PreviewPictureBox.Image)
+        Dim jpg = Path.Combine(Picked, "nothing.jpg")
+        Dialogs.Expect(Dialogs.File(jpg, 1))
+        Handler("Button1_Click")
+        Assert.StartsWith("Error on Saving: ", Dialogs.Shown.Last())
+        Assert.False(File.Exists(jpg))
     End Sub
 
     <Fact>
