@@ -33,29 +33,34 @@ namespace Tesseract_OCR
 
         public void RunInsertDeleteUpdateQry(string sql)
         {
-            // A failed Open is swallowed here; the failure then surfaces from ExecuteNonQuery
-            // below, which is not inside a try.
+            // Only an already open connection is let pass; any other Open failure goes to the
+            // caller.
             try
             {
                 cn.Open();
             }
-            catch
+            catch (InvalidOperationException)
             {
 
             }
 
             cmd.Connection = cn;
             cmd.CommandText = sql;
-            // If this throws, the Close below is skipped and the connection stays open on this
-            // instance.
-            cmd.ExecuteNonQuery();
+            // The connection is closed even when the statement fails.
             try
             {
-                cn.Close();
+                cmd.ExecuteNonQuery();
             }
-            catch
+            finally
             {
+                try
+                {
+                    cn.Close();
+                }
+                catch
+                {
 
+                }
             }
          }
 
@@ -110,7 +115,7 @@ namespace Tesseract_OCR
         MySqlDataAdapter da;
 
         /// <summary>
-        /// Open failures are swallowed; the failure shows up from ExecuteNonQuery instead.
+        /// Only an already open connection is let pass; any other Open failure goes to the caller.
         /// </summary>
         public void RunInsertDeleteUpdateQry(string sql)
         {
@@ -118,21 +123,27 @@ namespace Tesseract_OCR
             {
                 cn.Open();
             }
-            catch
+            catch (InvalidOperationException)
             {
 
             }
 
             cmd.Connection = cn;
             cmd.CommandText = sql;
-            cmd.ExecuteNonQuery();
             try
             {
-                cn.Close();
+                cmd.ExecuteNonQuery();
             }
-            catch
+            finally
             {
+                try
+                {
+                    cn.Close();
+                }
+                catch
+                {
 
+                }
             }
          }
 
@@ -199,6 +210,9 @@ public partial class Form1 : Form
                 TesseractEngine engine = new TesseractEngine(@"./tessdata", "eng", EngineMode.TesseractOnly);
                 Page page = engine.Process(bmp);
                 txtResult.Text = page.GetText();
+                page.Dispose();
+                engine.Dispose();
+                bmp.Dispose();
 
                 string str = txtResult.Text;
                 
@@ -230,9 +244,9 @@ public partial class Form1 : Form
                             str = "";
                         }
                     }
-                    catch
+                    catch (Exception ex)
                     {
-                     
+                        MessageBox.Show("Alarm not stored: " + ex.Message);
                     }
 
                 
@@ -284,6 +298,9 @@ public partial class Form1 : Form
             Page page = engine.Process(bmp);
             txtResult.Text = page.GetText();
             value = page.GetText();
+            page.Dispose();
+            engine.Dispose();
+            bmp.Dispose();
             string st = txtResult.Text;
 
             // Empty recognized text is reported as the fallback code 5801 on the queue and logged
@@ -422,9 +439,9 @@ public partial class Form1 : Form
         /// </summary>
         private void PushMessage(string strLabel, String strMessage, string strQueuePath)
         {
-            MessageQueue MQ = new MessageQueue(strQueuePath);
-            System.Messaging.Message M = new System.Messaging.Message(strMessage);
-            MQ.Send(M, strLabel);
+            using (MessageQueue MQ = new MessageQueue(strQueuePath))
+            using (System.Messaging.Message M = new System.Messaging.Message(strMessage))
+                MQ.Send(M, strLabel);
         }
 
 

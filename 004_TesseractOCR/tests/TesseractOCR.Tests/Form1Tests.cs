@@ -1,6 +1,7 @@
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.Linq;
 using System.Messaging;
 using System.Reflection;
 using System.Windows.Forms;
@@ -78,9 +79,30 @@ namespace TesseractOCR.Tests
         }
 
         [Fact]
-        public void Process_ShowsTheChosenImagesText_AndLogsItInBothDatabases()
+        public void Process_ShowsTheChosenImagesText_AndLogsItInBothDatabases_OrSaysItCouldNot()
         {
             Shot(chosen, "PROCESS 42");
+            string text = ProcessChosen();
+            Assert.Equal("PROCESS 42", text.Trim());
+            Assert.Equal(text, Sql(Infinite, "SELECT alarm_code FROM tbl_alarm WHERE alarm = @p0", text));
+            Assert.Equal(text, Sql(Sensor, "SELECT alarm_code FROM tbl_alarm WHERE alarm = @p0", text));
+
+            // An insert that fails is told, not dropped.
+            Sql(Infinite, "RENAME TABLE sensor_data.tbl_alarm TO sensor_data.tbl_alarm_away");
+            try
+            {
+                ProcessChosen();
+            }
+            finally
+            {
+                Sql(Infinite, "RENAME TABLE sensor_data.tbl_alarm_away TO sensor_data.tbl_alarm");
+            }
+            Assert.StartsWith("Alarm not stored: ", Dialogs.Shown.Last());
+        }
+
+        /// <summary>Presses Process on a new window and picks the chosen image; returns the text shown.</summary>
+        string ProcessChosen()
+        {
             Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory;
             using (var form = new Form1())
             {
@@ -89,10 +111,7 @@ namespace TesseractOCR.Tests
                 ((OpenFileDialog)typeof(Form1).GetField("openFileDialog", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form)).InitialDirectory = Environment.CurrentDirectory;
                 Dialogs.Expect(Dialogs.File(chosen));
                 typeof(Form1).GetMethod("btOCR_Click", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(form, new object[] { null, EventArgs.Empty });
-                string text = ((TextBox)typeof(Form1).GetField("txtResult", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form)).Text;
-                Assert.Equal("PROCESS 42", text.Trim());
-                Assert.Equal(text, Sql(Infinite, "SELECT alarm_code FROM tbl_alarm WHERE alarm = @p0", text));
-                Assert.Equal(text, Sql(Sensor, "SELECT alarm_code FROM tbl_alarm WHERE alarm = @p0", text));
+                return ((TextBox)typeof(Form1).GetField("txtResult", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form)).Text;
             }
         }
 
