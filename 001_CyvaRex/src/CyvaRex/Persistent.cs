@@ -3,7 +3,7 @@ using CyvaRex;
 namespace proInfiniteOCR
 {
     /// <summary>
-    /// The saved settings that 001 reads beyond 004's Persistent, typed by C1.cs's enums, with
+    /// The saved settings that 001 reads beyond 004's Persistent, typed by the enums of Enums.cs, with
     /// the defaults that 003's Config.vb gives the same names.
     /// </summary>
     public partial class Persistent
