@@ -109,20 +109,20 @@ namespace CyvaRex
         /// Returns every named process, each preceded by four spaces, so a non-empty result starts
         /// with that spacing and an empty string means no named process was found.
         /// </summary>
-        public string ReturnProccess()
+        public string ReturnProcesses()
         {
-            string strProccessName = "";
+            string strProcessNames = "";
             Process[] processlist = Process.GetProcesses();
 
             foreach (Process process in processlist)
             {
                 if (process.ProcessName != "")
                 {
-                    strProccessName = strProccessName + "    " + process.ProcessName;
+                    strProcessNames = strProcessNames + "    " + process.ProcessName;
                 }
             }
 
-            return strProccessName;
+            return strProcessNames;
         }
 
         public void KillQGem()

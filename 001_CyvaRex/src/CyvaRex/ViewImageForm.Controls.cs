@@ -40,7 +40,7 @@ namespace CyvaRex
         private System.Windows.Forms.ToolStripMenuItem menuSnapshot;
         private System.Windows.Forms.ToolStripMenuItem menuGetCounter;
         private System.Windows.Forms.ToolStripSeparator toolStripSeparator9;
-        private System.Windows.Forms.ToolStripMenuItem menuConfigration;
+        private System.Windows.Forms.ToolStripMenuItem menuConfiguration;
         private System.Windows.Forms.ToolStripContainer toolStripContainer1;
         private System.Windows.Forms.SplitContainer splitContainer1;
         private System.Windows.Forms.GroupBox gbProduction;

@@ -40,7 +40,7 @@ namespace CyvaRex
         private void timerRemoteCommand_Tick(object sender, EventArgs e)
         {
             string strSQL;
-            DataTable Ssource = new DataTable();
+            DataTable dtCommand = new DataTable();
             DBClass objDBClass = new DBClass();
             int intID = 0;
             string strSetting = "";
@@ -52,12 +52,12 @@ namespace CyvaRex
             if (intPulseStartAllowed == 1)
             {
                 strSQL = "select * from tbl_remote_command where status = '1' order by id desc limit 1 ";
-                Ssource = objDBClass.GetRecords(strSQL);
+                dtCommand = objDBClass.GetRecords(strSQL);
 
-                if (Ssource.Rows.Count > 0)
+                if (dtCommand.Rows.Count > 0)
                 {
-                    strSetting = Ssource.Rows[0]["command"].ToString();
-                    intID = int.Parse(Ssource.Rows[0]["id"].ToString());
+                    strSetting = dtCommand.Rows[0]["command"].ToString();
+                    intID = int.Parse(dtCommand.Rows[0]["id"].ToString());
 
                     if (strSetting == "Start")
                     {
@@ -168,9 +168,9 @@ namespace CyvaRex
                 this.lstPorts.Items.Clear();
                 this.lstBaudrate.Items.Clear();
                 string[] ports = System.IO.Ports.SerialPort.GetPortNames();
-                foreach (string port2 in ports)
+                foreach (string port in ports)
                 {
-                    lstPorts.Items.Add(port2);
+                    lstPorts.Items.Add(port);
                 }
                 string[] baudrate = { "9600", "19200", "38400", "57600", "115200", "230400" };
                 foreach (string baud in baudrate)

@@ -57,7 +57,7 @@ namespace CyvaRex {
       menuSnapshot = new ToolStripMenuItem();
       menuGetCounter = new ToolStripMenuItem();
       toolStripSeparator9 = new ToolStripSeparator();
-      menuConfigration = new ToolStripMenuItem();
+      menuConfiguration = new ToolStripMenuItem();
       toolStripContainer1 = new ToolStripContainer();
       splitContainer1 = new SplitContainer();
       gbProduction = new GroupBox();
@@ -363,7 +363,7 @@ namespace CyvaRex {
       //
       // deviceToolStripMenuItem
       //
-      deviceToolStripMenuItem.DropDownItems.AddRange(new ToolStripItem[] { menuConnect, menuDisconnect, menuSnapshot, menuGetCounter, toolStripSeparator9, menuConfigration });
+      deviceToolStripMenuItem.DropDownItems.AddRange(new ToolStripItem[] { menuConnect, menuDisconnect, menuSnapshot, menuGetCounter, toolStripSeparator9, menuConfiguration });
       deviceToolStripMenuItem.Name = "deviceToolStripMenuItem";
       deviceToolStripMenuItem.Size = new Size(54, 20);
       deviceToolStripMenuItem.Text = "Device";
@@ -404,12 +404,12 @@ namespace CyvaRex {
       toolStripSeparator9.Name = "toolStripSeparator9";
       toolStripSeparator9.Size = new Size(217, 6);
       //
-      // menuConfigration
+      // menuConfiguration
       //
-      menuConfigration.Name = "menuConfigration";
-      menuConfigration.Size = new Size(220, 22);
-      menuConfigration.Text = "Device Configuration...";
-      menuConfigration.Click += new EventHandler(deviceConfigurationToolStripMenuItem_Click);
+      menuConfiguration.Name = "menuConfiguration";
+      menuConfiguration.Size = new Size(220, 22);
+      menuConfiguration.Text = "Device Configuration...";
+      menuConfiguration.Click += new EventHandler(deviceConfigurationToolStripMenuItem_Click);
       //
       // toolStripContainer1
       //

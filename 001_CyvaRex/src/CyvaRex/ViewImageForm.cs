@@ -755,9 +755,9 @@ private void CloseSerial()
 {
 	try
 	{
-		// Oops records whether closing failed. It decides both whether the port object is replaced
+		// CloseFailed decides both whether the port object is replaced
 		// and which status message is kept.
-		bool Oops = false;
+		bool CloseFailed = false;
 			
 		invoker = new GeneralDelegate(EnableDataTimer);
 		this.Invoke(invoker, new object[] { false });
@@ -775,10 +775,10 @@ private void CloseSerial()
 		catch (Exception oEx)
 		{
 			toolStripStatusLabel1.Text = "Error closing port " + serialPort1.PortName + ".  " + oEx.Message;
-			Oops = true;
+			CloseFailed = true;
 		}
 
-		if (Oops)
+		if (CloseFailed)
 		{
 			try
 			{
@@ -806,7 +806,7 @@ private void CloseSerial()
 			{ }
 		}
 
-		if (!Oops)
+		if (!CloseFailed)
 			toolStripStatusLabel1.Text = "Serial port closed";
 	}
 	catch (Exception oEx)
