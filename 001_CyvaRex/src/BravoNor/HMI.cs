@@ -45,7 +45,7 @@ namespace BravoNor
         // Walks from the last coil down to index zero.
         while (intCounter > -1)
           {
-          if (Convert.ToBoolean(registers[intCounter]))
+          if (registers[intCounter])
             {
             strResult += "1";
             }

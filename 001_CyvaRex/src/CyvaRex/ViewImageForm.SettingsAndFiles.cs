@@ -67,7 +67,7 @@ namespace CyvaRex
 
 					configureVideoForm.trackBar1.Value = config.persistent.Quality;
 
-					configureVideoForm.numericUpDown1.Value = (decimal)config.persistent.Interval;
+					configureVideoForm.numericUpDown1.Value = config.persistent.Interval;
 					configureVideoForm.checkBox2.Checked = (config.persistent.UsbMode == UsbModes.Flash);
 
 					configureVideoForm.groupBox1.Enabled = config.DeviceHasMemory;
@@ -277,17 +277,17 @@ namespace CyvaRex
 					configureVideo2Form.checkBox10.Checked = (config.persistent.Encryption == YesNo.Yes);
 					configureVideo2Form.checkBox11.Checked = (config.persistent.EnableSerial == YesNo.Yes);
 
-					configureVideo2Form.numericUpDown1.Value = (decimal)config.persistent.Brightness;
-					configureVideo2Form.numericUpDown2.Value = (decimal)config.persistent.ForceWidth;
-					configureVideo2Form.numericUpDown3.Value = (decimal)config.persistent.ForceHeight;
-					configureVideo2Form.numericUpDown4.Value = (decimal)config.persistent.TopMargin;
-					configureVideo2Form.numericUpDown5.Value = (decimal)config.persistent.LeftMargin;
-					configureVideo2Form.numericUpDown6.Value = (decimal)config.persistent.RightFrame;
-					configureVideo2Form.numericUpDown7.Value = (decimal)config.persistent.BottomFrame;
-					configureVideo2Form.numericUpDown8.Value = (decimal)config.persistent.ShiftX;
-					configureVideo2Form.numericUpDown9.Value = (decimal)config.persistent.ShiftY;
+					configureVideo2Form.numericUpDown1.Value = config.persistent.Brightness;
+					configureVideo2Form.numericUpDown2.Value = config.persistent.ForceWidth;
+					configureVideo2Form.numericUpDown3.Value = config.persistent.ForceHeight;
+					configureVideo2Form.numericUpDown4.Value = config.persistent.TopMargin;
+					configureVideo2Form.numericUpDown5.Value = config.persistent.LeftMargin;
+					configureVideo2Form.numericUpDown6.Value = config.persistent.RightFrame;
+					configureVideo2Form.numericUpDown7.Value = config.persistent.BottomFrame;
+					configureVideo2Form.numericUpDown8.Value = config.persistent.ShiftX;
+					configureVideo2Form.numericUpDown9.Value = config.persistent.ShiftY;
 
-					configureVideo2Form.numericUpDown10.Value = (decimal)config.persistent.BaudRate;
+					configureVideo2Form.numericUpDown10.Value = config.persistent.BaudRate;
 
 					configureVideo2Form.groupBox5.Enabled = config.DeviceHasMemory;
 
@@ -471,7 +471,7 @@ namespace CyvaRex
 				// and counting all rely on that order.
 				treeView1.Nodes.Add("Local Images");	// [0]
 				treeView1.Nodes.Add("Remote Images");	// [1]
-				string target = (string)config.persistent.ImageStore;
+				string target = config.persistent.ImageStore;
 
 				DirectoryInfo di = new DirectoryInfo(target);
 
