@@ -21,8 +21,6 @@ namespace proGemMDBSync
 
         MySqlCommand cmd = new MySqlCommand();
 
-        string sql;
-
         MySqlDataAdapter da;
 
 
@@ -54,7 +52,6 @@ namespace proGemMDBSync
 
                 }
             }
-            string dtStr = DateTime.Now.ToString("T");
 
         }
 
