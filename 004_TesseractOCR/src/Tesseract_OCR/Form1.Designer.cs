@@ -77,7 +77,6 @@ namespace Tesseract_OCR
 
         #endregion
 
-        private System.Data.OleDb.OleDbConnection conn;
         private System.Windows.Forms.Button btOCR;
         private System.Windows.Forms.TextBox txtResult;
         private System.Windows.Forms.OpenFileDialog openFileDialog;

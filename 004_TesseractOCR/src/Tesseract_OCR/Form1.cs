@@ -27,7 +27,6 @@ namespace Tesseract_OCR
         /// </summary>
         private MySqlConnection cn = new MySqlConnection("server=sensor-db.example;database=sensor_data;password=YOUR_PASSWORD;username=sensor_user");
         private MySqlCommand cmd = new MySqlCommand();
-        private string sql;
 
         MySqlDataAdapter da;
 
@@ -110,7 +109,6 @@ namespace Tesseract_OCR
         /// </summary>
         private MySqlConnection cn = new MySqlConnection("server=localhost;database=infinite;password=YOUR_PASSWORD;username=root");
         private MySqlCommand cmd = new MySqlCommand();
-        private string sql;
 
         MySqlDataAdapter da;
 
@@ -225,7 +223,6 @@ public partial class Form1 : Form
                         else
                         {
                             string mystring;
-                            DataTable dt = new DataTable();
 
                             DBClass myDB = new DBClass();
                             DBClassLocal myDBA = new DBClassLocal();
@@ -240,8 +237,6 @@ public partial class Form1 : Form
                             myDB.RunInsertDeleteUpdateQry(mystring, new MySqlParameter("@code", txtResult.Text), new MySqlParameter("@alarm", txtResult.Text));
                             myDBA.RunInsertDeleteUpdateQry(mystring, new MySqlParameter("@code", txtResult.Text), new MySqlParameter("@alarm", txtResult.Text));
 
-
-                            str = "";
                         }
                     }
                     catch (Exception ex)
@@ -311,9 +306,7 @@ public partial class Form1 : Form
                 PushMessage("5801,1", "", ".\\private$\\sendalarm");
 
                 string mystring;
-                DataTable dt = new DataTable();
 
-                DBClass myDB = new DBClass();
                 DBClassLocal myDBA = new DBClassLocal();
 
                 mystring = "insert into tbl_alarm (alarm_code, alarm, file, date, time) values (";
@@ -329,15 +322,10 @@ public partial class Form1 : Form
                 string mystring;
                 DataTable dt = new DataTable();
 
-                DBClass myDB = new DBClass();
                 DBClassLocal myDBA = new DBClassLocal();
                 mystring = "SELECT * FROM tbl_alarm_list";
                 dt = myDBA.GetRecords(mystring);
                
-                // Row count of the alarm list; ret below is 5801 plus this, for example 5801 + 12
-                // = 5813.
-                int count = dt.Rows.Count;
-
                 string replacement = " ";
 
 
@@ -354,15 +342,6 @@ public partial class Form1 : Form
 
                 txtResult.Text = out1;
                 
-                long ret;
-                string newnumber;
-
-                string result32 = out1;
-                string result2 = out1;
-
-                ret = (5801 + count);
-                newnumber = ret.ToString();
-
 
 
                 // Text that was only whitespace becomes empty after trimming and gets the same
@@ -380,18 +359,13 @@ public partial class Form1 : Form
                     mystring += "'" + DateTime.Now.ToString("HH:mm:ss") + "') ";
                     myDBA.RunInsertDeleteUpdateQry(mystring, new MySqlParameter("@file", str));
 
-                    st = "";
-
                 }
                 else
                 {
-                    DataTable dt1 = new DataTable();
-
-                    DBClassLocal myDBAA = new DBClassLocal();
                     mystring = "select * from tbl_alarm_list where alarm_code = @code";
                     // Exact match of the cleaned text against alarm_code; any OCR difference falls
                     // through to the 5801 path.
-                    dt = myDBAA.GetRecords(mystring, new MySqlParameter("@code", out1));
+                    dt = myDBA.GetRecords(mystring, new MySqlParameter("@code", out1));
                     if (dt.Rows.Count > 0)
                     {
                         // Only the first matching row is used when several share the code.
@@ -428,7 +402,6 @@ public partial class Form1 : Form
                       
 
                     }
-                    st = "";
                 }
             }
         }
