@@ -188,12 +188,13 @@ public partial class Form1 : Form
         public Form1()
         {
             InitializeComponent();
-            // Files must run before Proccess, which reads the last entry of the list this fills.
+            // Files must run before ProcessScreenshot, which reads the last entry of the list this
+            // fills.
             Files();
 
             // Runs once at construction, so a startup with a readable screenshot sends one queue
             // message before the window is shown.
-            Proccess();
+            ProcessScreenshot();
             
         }
 
@@ -204,7 +205,7 @@ public partial class Form1 : Form
             {
                 Bitmap bmp = new Bitmap(openFileDialog.FileName);
                 // Relative tessdata path resolves against the working directory, unlike the
-                // absolute path used in Proccess.
+                // absolute path used in ProcessScreenshot.
                 TesseractEngine engine = new TesseractEngine(@"./tessdata", "eng", EngineMode.TesseractOnly);
                 Page page = engine.Process(bmp);
                 txtResult.Text = page.GetText();
@@ -212,30 +213,30 @@ public partial class Form1 : Form
                 engine.Dispose();
                 bmp.Dispose();
 
-                string str = txtResult.Text;
+                string text = txtResult.Text;
                 
                     try
                     {
-                        if (str == "")
+                        if (text == "")
                         {
 
                         }
                         else
                         {
-                            string mystring;
+                            string sql;
 
-                            DBClass myDB = new DBClass();
-                            DBClassLocal myDBA = new DBClassLocal();
+                            DBClass remoteDB = new DBClass();
+                            DBClassLocal localDB = new DBClassLocal();
 
-                            mystring = "insert into tbl_alarm (alarm_code, alarm, date, time) values (";
-                            mystring += "@code, ";
-                            mystring += "@alarm, ";
-                            mystring += "'" + DateTime.Now.ToString("yyyy-MM-dd") + "', ";
-                            mystring += "'" + DateTime.Now.ToString("HH:mm:ss") + "') ";
+                            sql = "insert into tbl_alarm (alarm_code, alarm, date, time) values (";
+                            sql += "@code, ";
+                            sql += "@alarm, ";
+                            sql += "'" + DateTime.Now.ToString("yyyy-MM-dd") + "', ";
+                            sql += "'" + DateTime.Now.ToString("HH:mm:ss") + "') ";
                             // The same insert is written to both the remote and local databases,
                             // with the raw OCR text used as both code and alarm.
-                            myDB.RunInsertDeleteUpdateQry(mystring, new MySqlParameter("@code", txtResult.Text), new MySqlParameter("@alarm", txtResult.Text));
-                            myDBA.RunInsertDeleteUpdateQry(mystring, new MySqlParameter("@code", txtResult.Text), new MySqlParameter("@alarm", txtResult.Text));
+                            remoteDB.RunInsertDeleteUpdateQry(sql, new MySqlParameter("@code", txtResult.Text), new MySqlParameter("@alarm", txtResult.Text));
+                            localDB.RunInsertDeleteUpdateQry(sql, new MySqlParameter("@code", txtResult.Text), new MySqlParameter("@alarm", txtResult.Text));
 
                         }
                     }
@@ -279,7 +280,7 @@ public partial class Form1 : Form
             return true;
         }
 
-        private void Proccess()
+        private void ProcessScreenshot()
         {
             // No screenshots means nothing is sent or logged.
             if (lstFile.Items.Count == 0)
@@ -287,8 +288,8 @@ public partial class Form1 : Form
 
             string value;
             // The last list entry is treated as the screenshot to recognize.
-            string str = lstFile.Items[lstFile.Items.Count - 1].ToString();
-            Bitmap bmp = new Bitmap(str);
+            string fileName = lstFile.Items[lstFile.Items.Count - 1].ToString();
+            Bitmap bmp = new Bitmap(fileName);
             TesseractEngine engine = new TesseractEngine(@"C:/ProgramData/MyInf/tessdata", "eng", EngineMode.TesseractOnly);
             Page page = engine.Process(bmp);
             txtResult.Text = page.GetText();
@@ -296,93 +297,93 @@ public partial class Form1 : Form
             page.Dispose();
             engine.Dispose();
             bmp.Dispose();
-            string st = txtResult.Text;
+            string text = txtResult.Text;
 
             // Empty recognized text is reported as the fallback code 5801 on the queue and logged
             // locally.
-            if (st == "")
+            if (text == "")
             {
                 // Queue label carries the code and a trailing ",1"; the message body is empty.
                 PushMessage("5801,1", "", ".\\private$\\sendalarm");
 
-                string mystring;
+                string sql;
 
-                DBClassLocal myDBA = new DBClassLocal();
+                DBClassLocal localDB = new DBClassLocal();
 
-                mystring = "insert into tbl_alarm (alarm_code, alarm, file, date, time) values (";
-                mystring += "'5801', ";
-                mystring += "'Unidentified ERROR', ";
-                mystring += "@file, ";
-                mystring += "'" + DateTime.Now.ToString("yyyy-MM-dd") + "', ";
-                mystring += "'" + DateTime.Now.ToString("HH:mm:ss") + "') ";
-                myDBA.RunInsertDeleteUpdateQry(mystring, new MySqlParameter("@file", str));
+                sql = "insert into tbl_alarm (alarm_code, alarm, file, date, time) values (";
+                sql += "'5801', ";
+                sql += "'Unidentified ERROR', ";
+                sql += "@file, ";
+                sql += "'" + DateTime.Now.ToString("yyyy-MM-dd") + "', ";
+                sql += "'" + DateTime.Now.ToString("HH:mm:ss") + "') ";
+                localDB.RunInsertDeleteUpdateQry(sql, new MySqlParameter("@file", fileName));
             }
             else
             {
-                string mystring;
+                string sql;
                 DataTable dt = new DataTable();
 
-                DBClassLocal myDBA = new DBClassLocal();
-                mystring = "SELECT * FROM tbl_alarm_list";
-                dt = myDBA.GetRecords(mystring);
+                DBClassLocal localDB = new DBClassLocal();
+                sql = "SELECT * FROM tbl_alarm_list";
+                dt = localDB.GetRecords(sql);
                
                 string replacement = " ";
 
 
                 // Line breaks are flattened to spaces so multi-line OCR output can be matched as
                 // one string against alarm_code.
-                string out1 = value.Trim().Replace("\r\n", replacement).Replace("\n", replacement).Replace("\r", replacement);
+                string alarmText = value.Trim().Replace("\r\n", replacement).Replace("\n", replacement).Replace("\r", replacement);
 
-                out1 = System.Text.RegularExpressions.Regex.Replace(out1.Trim(), @"\t|\n|\r", " ");
-                out1 = out1.Replace('\r', '\n');
-                out1 = out1.Replace(Environment.NewLine, " ");
+                alarmText = System.Text.RegularExpressions.Regex.Replace(alarmText.Trim(), @"\t|\n|\r", " ");
+                alarmText = alarmText.Replace('\r', '\n');
+                alarmText = alarmText.Replace(Environment.NewLine, " ");
                 // Strips this fixed text when it appears with two leading spaces, so the remainder
                 // can match a listed code.
-                out1 = out1.Replace("  L Load/Unload Wafer", "");
+                alarmText = alarmText.Replace("  L Load/Unload Wafer", "");
 
-                txtResult.Text = out1;
+                txtResult.Text = alarmText;
                 
 
 
                 // Text that was only whitespace becomes empty after trimming and gets the same
                 // fallback as no text.
-                if (out1 == "")
+                if (alarmText == "")
                 {
                     PushMessage("5801,1", "", ".\\private$\\sendalarm");
 
                     
-                    mystring = "insert into tbl_alarm (alarm_code, alarm, file, date, time) values (";
-                    mystring += "'5801', ";
-                    mystring += "'Unidentified ERROR', ";
-                    mystring += "@file, ";
-                    mystring += "'" + DateTime.Now.ToString("yyyy-MM-dd") + "', ";
-                    mystring += "'" + DateTime.Now.ToString("HH:mm:ss") + "') ";
-                    myDBA.RunInsertDeleteUpdateQry(mystring, new MySqlParameter("@file", str));
+                    sql = "insert into tbl_alarm (alarm_code, alarm, file, date, time) values (";
+                    sql += "'5801', ";
+                    sql += "'Unidentified ERROR', ";
+                    sql += "@file, ";
+                    sql += "'" + DateTime.Now.ToString("yyyy-MM-dd") + "', ";
+                    sql += "'" + DateTime.Now.ToString("HH:mm:ss") + "') ";
+                    localDB.RunInsertDeleteUpdateQry(sql, new MySqlParameter("@file", fileName));
 
                 }
                 else
                 {
-                    mystring = "select * from tbl_alarm_list where alarm_code = @code";
+                    sql = "select * from tbl_alarm_list where alarm_code = @code";
                     // Exact match of the cleaned text against alarm_code; any OCR difference falls
                     // through to the 5801 path.
-                    dt = myDBA.GetRecords(mystring, new MySqlParameter("@code", out1));
+                    dt = localDB.GetRecords(sql, new MySqlParameter("@code", alarmText));
                     if (dt.Rows.Count > 0)
                     {
                         // Only the first matching row is used when several share the code.
                         PushMessage(dt.Rows[0]["alarm_code_to_queue"].ToString() + ",1", "", ".\\private$\\sendalarm");
 
 
-                        mystring = "insert into tbl_alarm (alarm_code, alarm, file, date, time, data) values (";
+                        sql = "insert into tbl_alarm (alarm_code, alarm, file, date, time, data) values (";
 
                         // alarm_code_to_queue is concatenated into the SQL rather than passed as a
                         // parameter, so its value becomes part of the statement text.
-                        mystring += "'" + dt.Rows[0]["alarm_code_to_queue"].ToString() + "', ";
-                        mystring += "@alarm, ";
-                        mystring += "@file, ";
-                        mystring += "'" + DateTime.Now.ToString("yyyy-MM-dd") + "', ";
-                        mystring += "'" + DateTime.Now.ToString("HH:mm:ss") + "', ";
-                        mystring += "@data) ";
-                        myDBA.RunInsertDeleteUpdateQry(mystring, new MySqlParameter("@alarm", out1), new MySqlParameter("@file", str), new MySqlParameter("@data", out1));
+                        sql += "'" + dt.Rows[0]["alarm_code_to_queue"].ToString() + "', ";
+                        sql += "@alarm, ";
+                        sql += "@file, ";
+                        sql += "'" + DateTime.Now.ToString("yyyy-MM-dd") + "', ";
+                        sql += "'" + DateTime.Now.ToString("HH:mm:ss") + "', ";
+                        sql += "@data) ";
+                        localDB.RunInsertDeleteUpdateQry(sql, new MySqlParameter("@alarm", alarmText), new MySqlParameter("@file", fileName), new MySqlParameter("@data", alarmText));
                     }
                     else
                     {
@@ -391,13 +392,13 @@ public partial class Form1 : Form
                         PushMessage("5801,1", "", ".\\private$\\sendalarm");
 
 
-                        mystring = "insert into tbl_alarm (alarm_code, alarm, file, date, time) values (";
-                        mystring += "'5801', ";
-                        mystring += "'Unidentified ERROR', ";
-                        mystring += "@file, ";
-                        mystring += "'" + DateTime.Now.ToString("yyyy-MM-dd") + "', ";
-                        mystring += "'" + DateTime.Now.ToString("HH:mm:ss") + "') ";
-                        myDBA.RunInsertDeleteUpdateQry(mystring, new MySqlParameter("@file", str));
+                        sql = "insert into tbl_alarm (alarm_code, alarm, file, date, time) values (";
+                        sql += "'5801', ";
+                        sql += "'Unidentified ERROR', ";
+                        sql += "@file, ";
+                        sql += "'" + DateTime.Now.ToString("yyyy-MM-dd") + "', ";
+                        sql += "'" + DateTime.Now.ToString("HH:mm:ss") + "') ";
+                        localDB.RunInsertDeleteUpdateQry(sql, new MySqlParameter("@file", fileName));
 
                       
 
