@@ -3,7 +3,6 @@ Imports System.Drawing.Drawing2D
 Imports System.Drawing.Imaging
 
 Public Class transpPrivewForm
-    Private tempCnt As Boolean
     Dim bm_dest As Bitmap
     Dim bm_source As Bitmap
     Dim i As Short = 0,
@@ -11,13 +10,12 @@ Public Class transpPrivewForm
     ''' <summary>
     ''' These defaults apply until a drag or an ini read replaces them.
     ''' </summary>
-    Dim cropX As Integer = 208, cropY As Integer = 195, cropWidth As Integer = 192, cropHeight As Integer = 20, oCropX As Integer, oCropY As Integer
+    Dim cropX As Integer = 208, cropY As Integer = 195, cropWidth As Integer = 192, cropHeight As Integer = 20
     Dim cropBitmap As Bitmap
     Public cropPen As Pen
     Public cropPenSize As Integer = 1
     Public cropDashStyle As DashStyle = DashStyle.Solid
     Public cropPenColor As Color = Color.Yellow
-    Dim tmppoint As Point
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Me.PreviewPictureBox.Image = Nothing
@@ -46,7 +44,6 @@ Public Class transpPrivewForm
             bm_source.Dispose()
             Me.PreviewPictureBox.Image = bm_dest
             If bm_old IsNot Nothing Then bm_old.Dispose()
-            tempCnt = True
         Catch ex As Exception
 
         End Try
@@ -258,7 +255,6 @@ Public Class transpPrivewForm
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cropSaveBtn.Click
         Dim myDialog As New SaveFileDialog
         Dim strFilePath As String
-        Dim retV As Boolean = False
 
         myDialog.Filter = "JPEG files (*.jpg)|*.jpg|All files (*.*)|*.*"
         myDialog.FilterIndex = 1
@@ -268,10 +264,8 @@ Public Class transpPrivewForm
             strFilePath = myDialog.FileName
             Try
                 Dim img As Image = Me.PreviewPictureBox.Image
-                Dim fileName As String = "Alarm_" & DateTime.Now().ToString("yyyy-MM-dd_HH-mm-ss") & ".jpg"
-                Dim memS As Boolean
                 ' Saves at the crop size itself, without the 3x enlargement used by FinalSave.
-                memS = SavePhoto(img, strFilePath, cropWidth, cropHeight)
+                SavePhoto(img, strFilePath, cropWidth, cropHeight)
             Catch ex As Exception
                 MsgBox("Error on Saving: " & ex.Message)
             End Try
@@ -373,10 +367,9 @@ Public Class transpPrivewForm
 
             Dim img As Image = Me.PreviewPictureBox.Image
             Dim fileName As String = "C:\Infinite\Alarm\Alarm_" & DateTime.Now().ToString("yyyy-MM-dd_HH-mm-ss") & ".jpg"
-            Dim memS As Boolean = False
             ' Saves at three times the crop size, so a 192x20 crop becomes 576x60. The name has
             ' one-second resolution, so two saves in the same second write to the same file.
-            memS = SavePhoto(img, fileName, cropWidth * 3, cropHeight * 3)
+            SavePhoto(img, fileName, cropWidth * 3, cropHeight * 3)
         Catch ex As Exception
 
         End Try
