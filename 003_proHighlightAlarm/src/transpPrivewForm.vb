@@ -23,13 +23,11 @@ Public Class transpPrivewForm
 
     Private Sub resizingTrackBar_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles resizingTrackBar.ValueChanged
         Dim lScaleValue As Integer
-        Dim PictureBox1 As New PictureBox
 
         Try
-            lScaleValue = Int32.Parse(resizingTrackBar.Value)
+            lScaleValue = resizingTrackBar.Value
 
-            PictureBox1.Image = cropBitmap
-            bm_source = New Bitmap(PictureBox1.Image)
+            bm_source = New Bitmap(cropBitmap)
             Dim bm_old As Bitmap = bm_dest
 
             ' With the designer's default range of 0 to 10, a value of 0 gives a zero-sized
@@ -285,15 +283,13 @@ Public Class transpPrivewForm
     Public Function SavePhoto(ByVal src As Image, ByVal dest As String, ByVal w As Integer, ByVal h As Integer) As Boolean
         Try
 
-            Dim imgPhoto As Image = src
-
             Using bmPhoto As New Bitmap(w, h)
                 Dim rec As New Rectangle(0, 0, w, bmPhoto.Height)
                 Using grPhoto As Graphics = Graphics.FromImage(bmPhoto)
                     grPhoto.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
                     grPhoto.CompositingQuality = Drawing2D.CompositingQuality.HighQuality
                     grPhoto.InterpolationMode = Drawing2D.InterpolationMode.High
-                    grPhoto.DrawImage(imgPhoto, rec, 0, 0, imgPhoto.Width, imgPhoto.Height, GraphicsUnit.Pixel)
+                    grPhoto.DrawImage(src, rec, 0, 0, src.Width, src.Height, GraphicsUnit.Pixel)
                 End Using
 
                 Dim jgpEncoder As System.Drawing.Imaging.ImageCodecInfo = Nothing
