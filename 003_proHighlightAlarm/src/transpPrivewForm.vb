@@ -134,8 +134,8 @@ Public Class transpPrivewForm
         ' This runs after both Try blocks, so it is reached after a caught error. It is not
         ' reached when the size check exits the Sub early.
         Dim m_Setting As New Config
-        Using reader3 = New StreamReader("C:\ProgramData\Infinite\Settings.xml")
-            m_Setting.persistent = New System.Xml.Serialization.XmlSerializer(m_Setting.persistent.GetType).Deserialize(reader3)
+        Using settingsReader = New StreamReader("C:\ProgramData\Infinite\Settings.xml")
+            m_Setting.persistent = New System.Xml.Serialization.XmlSerializer(m_Setting.persistent.GetType).Deserialize(settingsReader)
         End Using
         m_Setting.persistent.AutoForceWidth = True
         m_Setting.persistent.AutoForceHeight = True
@@ -145,10 +145,10 @@ Public Class transpPrivewForm
         m_Setting.persistent.ForceHeight = Me.txtCH.Text
         m_Setting.persistent.TopMargin = Me.txtCY.Text
         m_Setting.persistent.LeftMargin = Me.txtCX.Text
-        Dim Writer3 = New System.Xml.Serialization.XmlSerializer(m_Setting.persistent.GetType)
-        Dim file4 = New System.IO.StreamWriter("C:\ProgramData\Infinite\Settings.xml")
-        Writer3.Serialize(file4, m_Setting.persistent)
-        file4.Close()
+        Dim serializer = New System.Xml.Serialization.XmlSerializer(m_Setting.persistent.GetType)
+        Dim settingsWriter = New System.IO.StreamWriter("C:\ProgramData\Infinite\Settings.xml")
+        serializer.Serialize(settingsWriter, m_Setting.persistent)
+        settingsWriter.Close()
     End Sub
 
     Private Sub PrepareImage()
@@ -217,9 +217,9 @@ Public Class transpPrivewForm
         Dim m_Setting As New Config
         m_Setting.UserSettingsFolder = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + "\Infinite\"
 
-        Using reader2 = New StreamReader("C:\ProgramData\Infinite\Settings.xml")
-            Dim Serial2 = New System.Xml.Serialization.XmlSerializer(m_Setting.persistent.GetType)
-            m_Setting.persistent = Serial2.Deserialize(reader2)
+        Using settingsReader = New StreamReader("C:\ProgramData\Infinite\Settings.xml")
+            Dim serializer = New System.Xml.Serialization.XmlSerializer(m_Setting.persistent.GetType)
+            m_Setting.persistent = serializer.Deserialize(settingsReader)
         End Using
 
         Dim folder As DirectoryInfo = New DirectoryInfo("C:\Infinite\RawAlarm\")
@@ -292,7 +292,7 @@ Public Class transpPrivewForm
                     grPhoto.DrawImage(src, rec, 0, 0, src.Width, src.Height, GraphicsUnit.Pixel)
                 End Using
 
-                Dim jgpEncoder As System.Drawing.Imaging.ImageCodecInfo = Nothing
+                Dim jpgEncoder As System.Drawing.Imaging.ImageCodecInfo = Nothing
                 Dim myEncoder As System.Drawing.Imaging.Encoder
                 Dim idx As Integer = 0
 
@@ -302,7 +302,7 @@ Public Class transpPrivewForm
                     ' The encoder is matched by its FormatDescription. If none matches, Save receives
                     ' Nothing and throws.
                     If imageEnc(idx).FormatDescription.Equals("JPEG") Then
-                        jgpEncoder = imageEnc(idx)
+                        jpgEncoder = imageEnc(idx)
                         Exit For
                     End If
                 Next idx
@@ -312,7 +312,7 @@ Public Class transpPrivewForm
                 Dim myEncoderParameter As New EncoderParameter(myEncoder, 60L)
                 myEncoderParameters.Param(0) = myEncoderParameter
 
-                bmPhoto.Save(dest, jgpEncoder, myEncoderParameters)
+                bmPhoto.Save(dest, jpgEncoder, myEncoderParameters)
 
             End Using
             Return True
