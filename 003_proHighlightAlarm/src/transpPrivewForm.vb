@@ -250,7 +250,7 @@ Public Class transpPrivewForm
         Me.Close()
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cropSaveBtn.Click
+    Private Sub cropSaveBtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cropSaveBtn.Click
         Dim myDialog As New SaveFileDialog
         Dim strFilePath As String
 

@@ -121,7 +121,7 @@ Public Class CropTests
         Drag(20, 30, 120, 70)
         form.resizingTrackBar.Value = 2
         Dialogs.Expect(Dialogs.File(jpg, 1))
-        Handler("Button1_Click")
+        Handler("cropSaveBtn_Click")
         Assert.True(form.SavePhoto(form.PreviewPictureBox.Image, jpg, 100, 40))
         Using img = Image.FromFile(jpg)
             Assert.Equal(ImageFormat.Jpeg, img.RawFormat)
@@ -144,7 +144,7 @@ Public Class CropTests
         Assert.Null(form.PreviewPictureBox.Image)
         Dim jpg = Path.Combine(Picked, "nothing.jpg")
         Dialogs.Expect(Dialogs.File(jpg, 1))
-        Handler("Button1_Click")
+        Handler("cropSaveBtn_Click")
         Assert.StartsWith("Error on Saving: ", Dialogs.Shown.Last())
         Assert.False(File.Exists(jpg))
     End Sub
